@@ -74,6 +74,13 @@ Partial Public Class CReplyToAllMonitor
         YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "ReplyToAllMonitor.IntializeFromMSI")
     End Function
 
+    ''' <summary>
+    ''' Copies the settings an installer left under InitialRTAMSettings, once.
+    ''' </summary>
+    Private Sub EnsureSettings()
+        InitializeFromMSI()
+    End Sub
+
     Private Sub CustomizeAppDataAndLogFilePath(ByVal newFolderLocation As String)
         On Error GoTo errorhandler
 

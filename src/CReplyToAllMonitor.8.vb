@@ -289,6 +289,13 @@ ErrorHandler:
     End Function
 
     ''' <summary>
+    ''' True when the address entry is a distribution list, that is, one with members.
+    ''' </summary>
+    Private Function HasDLAdresses(ByVal addressEntry As RDOAddressEntry) As Boolean
+        Return addressEntry IsNot Nothing AndAlso addressEntry.Members IsNot Nothing
+    End Function
+
+    ''' <summary>
     ''' Runs only while m_checkSelfRemoval is set; removes every recipient and reply-to entry IsMe
     ''' accepts, then shows the reply. Returns True once the reply is displayed.
     ''' </summary>

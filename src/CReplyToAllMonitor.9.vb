@@ -277,6 +277,23 @@ ErrorHandler:
         Err.Clear()
     End Function
     ''' <summary>
+    ''' The type name of an Outlook object, such as "MailItem", "Explorer" or "Inspector".
+    ''' </summary>
+    Private Function OutlookTypeName(ByVal olObject As Object) As String
+        Return TypeName(olObject)
+    End Function
+    ''' <summary>
+    ''' The Redemption view of an Outlook item, through this module's session. Offline,
+    ''' YSExplorerOpen makes no session, so one is made and attached here.
+    ''' </summary>
+    Private Function FetchRDOMail(ByVal olItem As Object) As Redemption.RDOMail
+        If m_myRDOSession Is Nothing Then
+            m_myRDOSession = CreateObject("SSOutlook.SSRDOSession")
+            m_myRDOSession.MAPIOBJECT = m_engine.olApp.GetNamespace("MAPI").MAPIOBJECT
+        End If
+        Return m_myRDOSession.GetRDOObjectFromOutlookObject(olItem)
+    End Function
+    ''' <summary>
     ''' This always returns True.
     ''' </summary>
     Private Function UsingOutlook2003OrBetter() As Boolean

@@ -196,7 +196,7 @@ Partial Public Class CReplyToAllMonitor
         End Get
     End Property
 
-    Private ReadOnly Property IModuleAPI_User() As String Implements IModuleAPI.User
+    Private ReadOnly Property User() As String Implements IModuleAPI.User
         Get
             Return YSUtil_GetUserNameFromVolumeLicenses()
         End Get

@@ -270,12 +270,12 @@ ErrorHandler:
         ' "...\WarningContents-ReplyToAllMonitor.html" becomes
         ' "...\WarningContents-ReplyToAllMonitorBCC.html". A path without
         ' "ReplyToAllMonitor.html", or an unlisted form value, keeps the base file.
-        If m_whichFormWanted = FormNameWanted.ReplyToAllMonitor Then
-        ElseIf m_whichFormWanted = FormNameWanted.ReplyToAllMonitorOD Then
+        If m_whichFormWanted = m_whichFormReplyToAllMonitor Then
+        ElseIf m_whichFormWanted = m_whichFormReplyToAllOD Then
             defaultContentsFileLocation = defaultContentsFileLocation.Replace("ReplyToAllMonitor.html", "ReplyToAllMonitorOD.html")
-        ElseIf m_whichFormWanted = FormNameWanted.ReplyToAllMonitorBCC Then
+        ElseIf m_whichFormWanted = m_whichFormReplyToAllBCC Then
             defaultContentsFileLocation = defaultContentsFileLocation.Replace("ReplyToAllMonitor.html", "ReplyToAllMonitorBCC.html")
-        ElseIf m_whichFormWanted = FormNameWanted.ReplyToAllMonitorDL Then
+        ElseIf m_whichFormWanted = m_whichFormReplyToAllDL Then
             defaultContentsFileLocation = defaultContentsFileLocation.Replace("ReplyToAllMonitor.html", "ReplyToAllMonitorDL.html")
         End If
 

@@ -1,0 +1,33 @@
+Imports Microsoft.Office.Interop.Outlook
+
+Public Class StartupTests
+
+    Private Shared Function OutlookWithTwoAccounts() As Application
+        Dim app As New Application()
+        app.Session.Accounts.Add(New Account("Work", "Exchange", New AddressEntry("Jane Doe", "jane@contoso.com", "/O=CONTOSO/OU=EXCHANGE/CN=JANE")))
+        app.Session.Accounts.Add(New Account("Home", "POP3", New AddressEntry("Jane at home", "jane@example.org")))
+        Return app
+    End Function
+
+    <Fact>
+    Public Sub StartupAndExplorerOpenCollectTheUsersAddressesLaterAccountsFirst()
+        ResetSettings()
+        Dim engine = StartEngine(OutlookWithTwoAccounts())
+
+        Assert.Equal("42", Setting("AddInId"))
+        Assert.Equal("42", engine.Module.Key)
+        Assert.Equal("ReplyToAllMonitor", engine.Module.RegistryName)
+        Assert.Equal("Reply To All Monitor", engine.Module.FriendlyName)
+        Assert.NotEqual("", engine.Module.Version)
+        Assert.Equal("Jane at home; jane@example.org; jane@example.org; Jane Doe; jane@contoso.com; /O=CONTOSO/OU=EXCHANGE/CN=JANE", Setting("SelfRemovalNames"))
+    End Sub
+
+    <Fact>
+    Public Sub SwitchedOffTheModuleCollectsNothing()
+        ResetSettings()
+        SaveSetting(AppTitle, "ElnetoSoftware", Section, "False")
+        StartEngine(OutlookWithTwoAccounts())
+
+        Assert.Equal("", Setting("SelfRemovalNames"))
+    End Sub
+End Class
