@@ -14,35 +14,35 @@ Partial Public Class CReplyToAllMonitor
 	''' Explorer handlers pass slot 0, because the selected item is not held in any tracked slot.
 	''' ProcessClick's result becomes Cancel, so True stops the reply or forward.
 	''' </summary>
-	Private Sub m_olExplorerMailItem_Reply(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olExplorerMailItem_Reply(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olExplorerMailItem.Reply
 		
 		Cancel = ProcessClick("MailItem", 0, "Reply", "Explorer")
 		
 		
 	End Sub
 	
-	Private Sub m_olExplorerMailItem_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olExplorerMailItem_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olExplorerMailItem.ReplyAll
 		
 		Cancel = ProcessClick("MailItem", 0, "ReplyToAll", "Explorer")
 		
 		
 	End Sub
 	
-	Private Sub m_olExplorerPostItem_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean)
+	Private Sub m_olExplorerPostItem_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean) Handles m_olExplorerPostItem.Forward
 		
 		Cancel = ProcessClick("PostItem", 0, "Forward", "Explorer")
 		
 		
 	End Sub
 	
-	Private Sub m_olExplorerPostItem_Reply(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olExplorerPostItem_Reply(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olExplorerPostItem.Reply
 		
 		Cancel = ProcessClick("PostItem", 0, "Reply", "Explorer")
 		
 		
 	End Sub
 	
-	Private Sub m_olExplorerPostItem_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olExplorerPostItem_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olExplorerPostItem.ReplyAll
 		
 		Cancel = ProcessClick("PostItem", 0, "ReplyToAll", "Explorer")
 		
@@ -51,21 +51,21 @@ Partial Public Class CReplyToAllMonitor
 	
 	
 	
-	Private Sub m_olExplorerMeetingItem_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean)
+	Private Sub m_olExplorerMeetingItem_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean) Handles m_olExplorerMeetingItem.Forward
 		
 		Cancel = ProcessClick("MeetingItem", 0, "Forward", "Explorer")
 		
 		
 	End Sub
 	
-	Private Sub m_olExplorerMeetingItem_Reply(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olExplorerMeetingItem_Reply(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olExplorerMeetingItem.Reply
 		
 		Cancel = ProcessClick("MeetingItem", 0, "Reply", "Explorer")
 		
 		
 	End Sub
 	
-	Private Sub m_olExplorerMeetingItem_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olExplorerMeetingItem_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olExplorerMeetingItem.ReplyAll
 		
 		Cancel = ProcessClick("MeetingItem", 0, "ReplyToAll", "Explorer")
 		
@@ -402,210 +402,210 @@ Partial Public Class CReplyToAllMonitor
 	''' Inspector handlers pass their own slot number. The number must match the field the handler
 	''' belongs to, or ProcessClick will look at the wrong item.
 	''' </summary>
-	Private Sub m_olMailItem1_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem1_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean) Handles m_olMailItem1.Forward
 		
 		Cancel = ProcessClick("MailItem", 1, "Forward", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem2_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem2_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean) Handles m_olMailItem2.Forward
 		
 		Cancel = ProcessClick("MailItem", 2, "Forward", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem3_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem3_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean) Handles m_olMailItem3.Forward
 		
 		Cancel = ProcessClick("MailItem", 3, "Forward", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem4_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem4_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean) Handles m_olMailItem4.Forward
 		
 		Cancel = ProcessClick("MailItem", 4, "Forward", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem5_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem5_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean) Handles m_olMailItem5.Forward
 		
 		Cancel = ProcessClick("MailItem", 5, "Forward", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem6_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem6_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean) Handles m_olMailItem6.Forward
 		
 		Cancel = ProcessClick("MailItem", 6, "Forward", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem7_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem7_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean) Handles m_olMailItem7.Forward
 		
 		Cancel = ProcessClick("MailItem", 7, "Forward", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem8_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem8_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean) Handles m_olMailItem8.Forward
 		
 		Cancel = ProcessClick("MailItem", 8, "Forward", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem9_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem9_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean) Handles m_olMailItem9.Forward
 		
 		Cancel = ProcessClick("MailItem", 9, "Forward", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem10_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem10_Forward(ByVal [Forward] As Object, ByRef Cancel As Boolean) Handles m_olMailItem10.Forward
 		
 		Cancel = ProcessClick("MailItem", 10, "Forward", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem1_Reply(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem1_Reply(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olMailItem1.Reply
 		
 		Cancel = ProcessClick("MailItem", 1, "Reply", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem2_Reply(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem2_Reply(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olMailItem2.Reply
 		
 		Cancel = ProcessClick("MailItem", 2, "Reply", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem3_Reply(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem3_Reply(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olMailItem3.Reply
 		
 		Cancel = ProcessClick("MailItem", 3, "Reply", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem4_Reply(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem4_Reply(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olMailItem4.Reply
 		
 		Cancel = ProcessClick("MailItem", 4, "Reply", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem5_Reply(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem5_Reply(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olMailItem5.Reply
 		
 		Cancel = ProcessClick("MailItem", 5, "Reply", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem6_Reply(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem6_Reply(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olMailItem6.Reply
 		
 		Cancel = ProcessClick("MailItem", 6, "Reply", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem7_Reply(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem7_Reply(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olMailItem7.Reply
 		
 		Cancel = ProcessClick("MailItem", 7, "Reply", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem8_Reply(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem8_Reply(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olMailItem8.Reply
 		
 		Cancel = ProcessClick("MailItem", 8, "Reply", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem9_Reply(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem9_Reply(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olMailItem9.Reply
 		
 		Cancel = ProcessClick("MailItem", 9, "Reply", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem10_Reply(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem10_Reply(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olMailItem10.Reply
 		
 		Cancel = ProcessClick("MailItem", 10, "Reply", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem1_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem1_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olMailItem1.ReplyAll
 		
 		Cancel = ProcessClick("MailItem", 1, "ReplyToAll", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem2_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem2_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olMailItem2.ReplyAll
 		
 		Cancel = ProcessClick("MailItem", 2, "ReplyToAll", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem3_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem3_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olMailItem3.ReplyAll
 		
 		Cancel = ProcessClick("MailItem", 3, "ReplyToAll", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem4_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem4_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olMailItem4.ReplyAll
 		
 		Cancel = ProcessClick("MailItem", 4, "ReplyToAll", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem5_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem5_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olMailItem5.ReplyAll
 		
 		Cancel = ProcessClick("MailItem", 5, "ReplyToAll", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem6_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem6_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olMailItem6.ReplyAll
 		
 		Cancel = ProcessClick("MailItem", 6, "ReplyToAll", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem7_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem7_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olMailItem7.ReplyAll
 		
 		Cancel = ProcessClick("MailItem", 7, "ReplyToAll", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem8_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem8_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olMailItem8.ReplyAll
 		
 		Cancel = ProcessClick("MailItem", 8, "ReplyToAll", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem9_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem9_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olMailItem9.ReplyAll
 		
 		Cancel = ProcessClick("MailItem", 9, "ReplyToAll", "Inspector")
 		
 		
 	End Sub
 	
-	Private Sub m_olMailItem10_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean)
+	Private Sub m_olMailItem10_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean) Handles m_olMailItem10.ReplyAll
 		
 		Cancel = ProcessClick("MailItem", 10, "ReplyToAll", "Inspector")
 		
@@ -616,61 +616,61 @@ Partial Public Class CReplyToAllMonitor
 	''' Send frees the slot for the next opened item by dropping the reference. It makes no COM
 	''' release call and leaves Cancel untouched, so the send goes ahead.
 	''' </summary>
-	Private Sub m_olMailItem1_Send(ByRef Cancel As Boolean)
+	Private Sub m_olMailItem1_Send(ByRef Cancel As Boolean) Handles m_olMailItem1.Send
 		
 		m_olMailItem1 = Nothing
 		
 	End Sub
 	
-	Private Sub m_olMailItem2_Send(ByRef Cancel As Boolean)
+	Private Sub m_olMailItem2_Send(ByRef Cancel As Boolean) Handles m_olMailItem2.Send
 		
 		m_olMailItem2 = Nothing
 		
 	End Sub
 	
-	Private Sub m_olMailItem3_Send(ByRef Cancel As Boolean)
+	Private Sub m_olMailItem3_Send(ByRef Cancel As Boolean) Handles m_olMailItem3.Send
 		
 		m_olMailItem3 = Nothing
 		
 	End Sub
 	
-	Private Sub m_olMailItem4_Send(ByRef Cancel As Boolean)
+	Private Sub m_olMailItem4_Send(ByRef Cancel As Boolean) Handles m_olMailItem4.Send
 		
 		m_olMailItem4 = Nothing
 		
 	End Sub
 	
-	Private Sub m_olMailItem5_Send(ByRef Cancel As Boolean)
+	Private Sub m_olMailItem5_Send(ByRef Cancel As Boolean) Handles m_olMailItem5.Send
 		
 		m_olMailItem5 = Nothing
 		
 	End Sub
 	
-	Private Sub m_olMailItem6_Send(ByRef Cancel As Boolean)
+	Private Sub m_olMailItem6_Send(ByRef Cancel As Boolean) Handles m_olMailItem6.Send
 		
 		m_olMailItem6 = Nothing
 		
 	End Sub
 	
-	Private Sub m_olMailItem7_Send(ByRef Cancel As Boolean)
+	Private Sub m_olMailItem7_Send(ByRef Cancel As Boolean) Handles m_olMailItem7.Send
 		
 		m_olMailItem7 = Nothing
 		
 	End Sub
 	
-	Private Sub m_olMailItem8_Send(ByRef Cancel As Boolean)
+	Private Sub m_olMailItem8_Send(ByRef Cancel As Boolean) Handles m_olMailItem8.Send
 		
 		m_olMailItem8 = Nothing
 		
 	End Sub
 	
-	Private Sub m_olMailItem9_Send(ByRef Cancel As Boolean)
+	Private Sub m_olMailItem9_Send(ByRef Cancel As Boolean) Handles m_olMailItem9.Send
 		
 		m_olMailItem9 = Nothing
 		
 	End Sub
 	
-	Private Sub m_olMailItem10_Send(ByRef Cancel As Boolean)
+	Private Sub m_olMailItem10_Send(ByRef Cancel As Boolean) Handles m_olMailItem10.Send
 		
 		m_olMailItem10 = Nothing
 		
@@ -681,7 +681,7 @@ Partial Public Class CReplyToAllMonitor
 	''' Close releases the COM item before clearing the field. The field is the argument to the
 	''' release call, so clearing it first would release nothing.
 	''' </summary>
-	Private Sub m_olMailItem1_Close(ByRef Cancel As Boolean)
+	Private Sub m_olMailItem1_Close(ByRef Cancel As Boolean) Handles m_olMailItem1.Close
 		
 		On Error GoTo ErrHandler
 		
@@ -702,7 +702,7 @@ Partial Public Class CReplyToAllMonitor
 		
 	End Sub
 	
-	Private Sub m_olMailItem2_Close(ByRef Cancel As Boolean)
+	Private Sub m_olMailItem2_Close(ByRef Cancel As Boolean) Handles m_olMailItem2.Close
 		
 		On Error GoTo ErrHandler
 		
@@ -719,7 +719,7 @@ Partial Public Class CReplyToAllMonitor
 		
 	End Sub
 	
-	Private Sub m_olMailItem3_Close(ByRef Cancel As Boolean)
+	Private Sub m_olMailItem3_Close(ByRef Cancel As Boolean) Handles m_olMailItem3.Close
 		
 		On Error GoTo ErrHandler
 		
@@ -736,7 +736,7 @@ Partial Public Class CReplyToAllMonitor
 		
 	End Sub
 	
-	Private Sub m_olMailItem4_Close(ByRef Cancel As Boolean)
+	Private Sub m_olMailItem4_Close(ByRef Cancel As Boolean) Handles m_olMailItem4.Close
 		
 		On Error GoTo ErrHandler
 		
@@ -753,7 +753,7 @@ Partial Public Class CReplyToAllMonitor
 		
 	End Sub
 	
-	Private Sub m_olMailItem5_Close(ByRef Cancel As Boolean)
+	Private Sub m_olMailItem5_Close(ByRef Cancel As Boolean) Handles m_olMailItem5.Close
 		
 		On Error GoTo ErrHandler
 		

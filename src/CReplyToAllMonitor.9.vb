@@ -436,6 +436,13 @@ ErrorHandler:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "ReplyToAllMonitor.ProcessClick")
         Exit Function
     End Function
+    ''' <summary>
+    ''' Ends the wait window that ProcessClick opens after each click.
+    ''' </summary>
+    Private Sub m_ProcessClickTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles m_ProcessClickTimer.Tick
+        m_ProcessClickTimer.Stop()
+        m_ProcessClickWaitTimer = False
+    End Sub
     Private Function CloseOrigWanted(ByRef olVersion As String) As Boolean
         ' here we flip the flag that the client (user) sets in the Outlook registry.  If it is on (1) then the client would like
         ' to close the original email after Reply/ReplyAll/Forward
@@ -481,7 +488,7 @@ ErrorHandler:
         Err.Clear()
         Exit Function
     End Function
-    Private Sub m_olExplorer_SelectionChange()
+    Private Sub m_olExplorer_SelectionChange() Handles m_olExplorer.SelectionChange
         'supports Outlook 2002 and 2003.  We cache the item for later analysis
         Dim myOlExplorer As Outlook.Explorer
         Dim myOlSelection As Outlook.Selection
@@ -513,7 +520,7 @@ ErrorHandler:
 ErrorHandler:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, , "ReplyToAllMonitor.SelectionChange(1)")
     End Sub
-    Private Sub m_olExplorer2_SelectionChange()
+    Private Sub m_olExplorer2_SelectionChange() Handles m_olExplorer2.SelectionChange
         'supports Outlook 2002 and 2003.  We cache the item for later analysis
         Dim myOlExplorer As Outlook.Explorer
         Dim myOlSelection As Outlook.Selection
@@ -541,7 +548,7 @@ ErrorHandler:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, , "ReplyToAllMonitor.SelectionChange(2)")
 
     End Sub
-    Private Sub m_olExplorer3_SelectionChange()
+    Private Sub m_olExplorer3_SelectionChange() Handles m_olExplorer3.SelectionChange
         'supports Outlook 2002 and 2003.  We cache the item for later analysis
         Dim myOlExplorer As Outlook.Explorer
         Dim myOlSelection As Outlook.Selection
@@ -698,7 +705,7 @@ ErrorHandler:
     ''' Cancel takes ProcessClick's result. For "Forward" that is always False, and an error inside
     ''' ProcessClick also yields False, so the forward is never blocked here.
     ''' </summary>
-    Private Sub m_olExplorerMailItem_Forward(ByVal Forward As Object, ByRef Cancel As Boolean)
+    Private Sub m_olExplorerMailItem_Forward(ByVal Forward As Object, ByRef Cancel As Boolean) Handles m_olExplorerMailItem.Forward
         ' this event is only fired in the explorer scenario for Reply and Forward.  These methods are
         ' command bar pushbuttons and not outlook base modal buttons.
         ' If you do not set the cancel button to true here the user gets a double reply window

@@ -1,5 +1,8 @@
 Imports System.Threading
 Imports ElnetoInterfaceEngine
+Imports Example
+Imports Microsoft.Office.Interop.Outlook
+Imports OutlookStandIn
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
@@ -27,10 +30,56 @@ Public Module Host
     End Function
 
     ''' <summary>The engine stand-in, loading the module by its ProgId over this Outlook.</summary>
-    Public Function StartEngine(app As Microsoft.Office.Interop.Outlook.Application) As Engine
+    Public Function StartEngine(app As Application) As Engine
         Return New Engine(app, "CReplyToAllMonitor_NET.CReplyToAllMonitor")
     End Function
+
+    ''' <summary>The user Jane Doe, her colleagues, a partner, lists and her two accounts, in the example's
+    ''' mailbox format; a test adds its messages.</summary>
+    Public ReadOnly People As String() = {
+        "person  Jane Doe | jane.doe@contoso.com | /O=CONTOSO/OU=EXCHANGE/CN=RECIPIENTS/CN=JANE.DOE",
+        "person  Ravi Patel | ravi.patel@contoso.com | /O=CONTOSO/OU=EXCHANGE/CN=RECIPIENTS/CN=RAVI.PATEL",
+        "person  Mia Wong | mia.wong@contoso.com | /O=CONTOSO/OU=EXCHANGE/CN=RECIPIENTS/CN=MIA.WONG",
+        "person  Tom Berg | tom@fabrikam.com",
+        "list    All Staff | allstaff@contoso.com | /O=CONTOSO/OU=EXCHANGE/CN=RECIPIENTS/CN=ALLSTAFF | Jane Doe; Ravi Patel; Mia Wong",
+        "private Book Club | Tom Berg; lena@example.org",
+        "account Jane Doe (Contoso) | Exchange | Jane Doe",
+        "account Jane at home | IMAP | jane@example.org"}
 End Module
+
+''' <summary>Outlook with the mailbox of People and the lines given, and the engine with the module started.</summary>
+Public Class Desk
+    Public ReadOnly Property Mailbox As Mailbox
+    Public ReadOnly Property Engine As Engine
+
+    Public Sub New(ParamArray lines() As String)
+        Mailbox = New Mailbox(People.Concat(lines))
+        Engine = StartEngine(Outlook)
+    End Sub
+
+    Public ReadOnly Property Outlook As Application
+        Get
+            Return Mailbox.Outlook
+        End Get
+    End Property
+
+    ''' <summary>Message n, numbered from 1 in the order of the lines.</summary>
+    Public Function Message(n As Integer) As OutlookItem
+        Return Mailbox.Messages(n - 1)
+    End Function
+
+    ''' <summary>The subjects of the open inspectors' items.</summary>
+    Public Function Displayed() As String()
+        Return Outlook.Inspectors.Select(Function(inspector) CType(inspector.CurrentItem, OutlookItem).Subject).ToArray()
+    End Function
+End Class
+
+''' <summary>Each test starts from the module's default settings.</summary>
+Public MustInherit Class ModuleTest
+    Protected Sub New()
+        ResetSettings()
+    End Sub
+End Class
 
 ''' <summary>The user at the screen: answers each dialog that opens with the next answer (a button's
 ''' text), and notes what each showed. A dialog with no answer left is closed and noted too.</summary>
@@ -53,7 +102,7 @@ Public NotInheritable Class User
     Private Sub Watch()
         Do Until m_stopped
             Thread.Sleep(100)
-            For Each dialog In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+            For Each dialog In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
                 dialog.Invoke(Sub() Answer(dialog))
             Next
         Loop
@@ -62,8 +111,12 @@ Public NotInheritable Class User
     Private Sub Answer(dialog As Form)
         If Not dialog.Visible Then Return
         Dim controls = Descendants(dialog)
+        ' A message box under Mono draws its text itself, keeping it in a field.
+        Dim message = dialog.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dim texts = controls.Where(Function(c) c.Visible AndAlso c.Text <> "").Select(Function(c) c.Text.Replace("&", ""))
+        If message IsNot Nothing Then texts = texts.Prepend(CStr(message.GetValue(dialog)))
         SyncLock Seen
-            Seen.Add(String.Join("|", {dialog.Text}.Concat(controls.Where(Function(c) c.Visible AndAlso c.Text <> "").Select(Function(c) c.Text.Replace("&", "")))))
+            Seen.Add(String.Join("|", texts.Prepend(dialog.Text)))
         End SyncLock
         Dim wanted As String = If(m_answers.Count > 0, m_answers.Dequeue(), Nothing)
         Dim button = controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Visible AndAlso b.Text.Replace("&", "") = wanted)

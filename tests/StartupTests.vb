@@ -1,6 +1,7 @@
 Imports Microsoft.Office.Interop.Outlook
 
 Public Class StartupTests
+    Inherits ModuleTest
 
     Private Shared Function OutlookWithTwoAccounts() As Application
         Dim app As New Application()
@@ -11,7 +12,6 @@ Public Class StartupTests
 
     <Fact>
     Public Sub StartupAndExplorerOpenCollectTheUsersAddressesLaterAccountsFirst()
-        ResetSettings()
         Dim engine = StartEngine(OutlookWithTwoAccounts())
 
         Assert.Equal("42", Setting("AddInId"))
@@ -24,7 +24,6 @@ Public Class StartupTests
 
     <Fact>
     Public Sub SwitchedOffTheModuleCollectsNothing()
-        ResetSettings()
         SaveSetting(AppTitle, "ElnetoSoftware", Section, "False")
         StartEngine(OutlookWithTwoAccounts())
 
