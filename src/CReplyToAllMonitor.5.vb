@@ -16,7 +16,7 @@ Imports Outlook = Microsoft.Office.Interop.Outlook
 Partial Public Class CReplyToAllMonitor
     Implements ElnetoInterfaceEngine.IModuleAPI
 
-    Private Function GetListOfRecipients(olItem As Outlook.MailItem) As Collection(Of String)
+    Private Function GetListOfRecipients(olItem As RDOMail) As Collection(Of String)
         On Error GoTo ProcError
 
         Dim RecipientList As Collection(Of String) = Nothing
@@ -73,7 +73,7 @@ ProcError:
         GetListOfRecipients = Nothing
     End Function
 
-    Private Function GetListOfRecipientsRaw(olItem As Outlook.MailItem) As Collection(Of String)
+    Private Function GetListOfRecipientsRaw(olItem As RDOMail) As Collection(Of String)
         On Error GoTo ProcError
 
         Dim RecipientList As Collection(Of String) = Nothing

@@ -293,7 +293,7 @@ Partial Public Class CReplyToAllMonitor
                             warningToDisplay.StartFlashTime = -1
                         End If
                         If Not CBool(GetSetting(YSUtil_GetAppTitle(), m_section, "DisplayOnlyExternalRecipientsWanted", "True")) Then
-                            warningToDisplay.ListOfExternalAddresses = GetListOfRecipients(CType(rdoMailItem, MailItem))
+                            warningToDisplay.ListOfExternalAddresses = GetListOfRecipients(rdoMailItem)
                         End If
                         title = GetSetting(YSUtil_GetAppTitle(), m_section, "DisplayPromptBCCTitle", "<p style=""color:RGB(194,0,0);font-size:13.00pt;font-family:Calibri;font-weight:bold; text-align:left;"">BCC Warning</span><br><br>")
                         WriteToLog(myProcName, "Title: " & title)

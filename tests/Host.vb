@@ -87,11 +87,14 @@ Public NotInheritable Class User
     Implements IDisposable
 
     Private ReadOnly m_answers As Queue(Of String)
+    Private ReadOnly m_answered As New HashSet(Of Form)
     Private ReadOnly m_watcher As Thread
     Private m_stopped As Boolean
 
     ''' <summary>Each dialog seen: its caption, then the texts of its labels and buttons, joined by "|".</summary>
     Public ReadOnly Property Seen As New List(Of String)
+    ''' <summary>Called with each dialog, on its thread, before it is answered.</summary>
+    Public Property Inspect As Action(Of Form)
 
     Public Sub New(ParamArray answers() As String)
         m_answers = New Queue(Of String)(answers)
@@ -102,14 +105,14 @@ Public NotInheritable Class User
     Private Sub Watch()
         Do Until m_stopped
             Thread.Sleep(100)
-            For Each dialog In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
-                dialog.Invoke(Sub() Answer(dialog))
-            Next
+            ' The dialog on top: the last one opened.
+            Dim dialog = System.Windows.Forms.Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal)
+            If dialog IsNot Nothing Then dialog.Invoke(Sub() Answer(dialog))
         Loop
     End Sub
 
     Private Sub Answer(dialog As Form)
-        If Not dialog.Visible Then Return
+        If Not dialog.Visible OrElse Not m_answered.Add(dialog) Then Return
         Dim controls = Descendants(dialog)
         ' A message box under Mono draws its text itself, keeping it in a field.
         Dim message = dialog.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
@@ -118,6 +121,7 @@ Public NotInheritable Class User
         SyncLock Seen
             Seen.Add(String.Join("|", texts.Prepend(dialog.Text)))
         End SyncLock
+        Inspect?.Invoke(dialog)
         Dim wanted As String = If(m_answers.Count > 0, m_answers.Dequeue(), Nothing)
         Dim button = controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Visible AndAlso b.Text.Replace("&", "") = wanted)
         If button IsNot Nothing Then button.PerformClick() Else dialog.Close()
