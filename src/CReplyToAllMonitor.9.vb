@@ -83,7 +83,7 @@ ErrorHandler:
         Exit Function
 
     End Function
-    Private Function IsMe(ByRef RDOrecip As Redemption.RDORecipient) As Boolean
+    Private Function IsMe(ByRef RDOrecip As Object) As Boolean
         ' returns true if the email belongs to ME
         On Error GoTo ErrorHandler
         'prevents popping the reply screen if not the mailbox recipient
