@@ -350,8 +350,7 @@ ErrorHandler:
 
     ''' <summary>
     ''' Asks before replying to more than one recipient, or to a single recipient that
-    ''' IsRecipientADLSafeMail treats as a list. Returns True only when the user answers No in the
-    ''' Standard prompt.
+    ''' IsRecipientADLSafeMail treats as a list. Returns True only when the user answers No.
     ''' </summary>
     Private Function CheckForMultipleRecipients(ByVal RDOmail As Redemption.RDOMail) As Boolean
 
@@ -420,6 +419,7 @@ ErrorHandler:
 
                     displayMessage = 1
                     Dim answer As VB.MsgBoxResult = htmlWarningPrompt.Ask(MsgBoxStyle.YesNo, m_friendlyName, displayMessage, Nothing)
+                    If answer = MsgBoxResult.No Then CheckForMultipleRecipients = True
                 Else
                     ' For example, with the default threshold of 1, three recipients trigger the
                     ' prompt and one does not. A non-numeric registry value fails conversion and
