@@ -583,7 +583,7 @@ errHandler:
                 End If
             Next
         End If
-        If AllowedMessageClass Then
+        If Not AllowedMessageClass Then
             Return AllowedMessageClass
         End If
 
