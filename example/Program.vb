@@ -14,6 +14,9 @@ Public Module Program
         Dim outlook As Application = mailbox.Outlook
         Dim engine As New Engine(outlook, "CReplyToAllMonitor_NET.CReplyToAllMonitor")
         Console.WriteLine("started; " & Usage)
+        For Each message In mailbox.Messages
+            Console.WriteLine($"{mailbox.Messages.IndexOf(message) + 1}: {message.Subject} ({message.Parent.Name}, EntryID {message.EntryID})")
+        Next
         Do
             Dim line As String = Console.ReadLine()
             If line Is Nothing Then Exit Do

@@ -74,9 +74,15 @@ Public Class Desk
     End Function
 End Class
 
-''' <summary>Each test starts from the module's default settings.</summary>
+''' <summary>Each test starts from the module's default settings and leaves them so.</summary>
 Public MustInherit Class ModuleTest
+    Implements IDisposable
+
     Protected Sub New()
+        ResetSettings()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
         ResetSettings()
     End Sub
 End Class
