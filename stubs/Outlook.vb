@@ -19,13 +19,10 @@ Namespace Microsoft.Office.Interop.Outlook
 
     Public Enum OlItemType
         olMailItem = 0
-        olPostItem = 6
     End Enum
 
     Public Enum OlInspectorClose
-        olSave = 0
         olDiscard = 1
-        olPromptForSave = 2
     End Enum
 
     Public Enum OlSaveAsType
@@ -114,15 +111,9 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
+        ''' <summary>A new mail item (the only kind the add-in makes), in Drafts.</summary>
         Public Function CreateItem(ItemType As OlItemType) As Object
-            Dim item As OutlookItem
-            If ItemType = OlItemType.olPostItem Then
-                item = New OutlookStandIn.PostItem(m_session)
-            Else
-                item = New OutlookStandIn.MailItem(m_session)
-            End If
-            item.Parent = m_session.GetDefaultFolder(OlDefaultFolders.olFolderDrafts)
-            Return item
+            Return New OutlookStandIn.MailItem(m_session) With {.Parent = m_session.GetDefaultFolder(OlDefaultFolders.olFolderDrafts)}
         End Function
 
         Friend Sub Activate(window As Object)
