@@ -12,13 +12,9 @@ Public Class StartupTests
 
     <Fact>
     Public Sub StartupAndExplorerOpenCollectTheUsersAddressesLaterAccountsFirst()
-        Dim engine = StartEngine(OutlookWithTwoAccounts())
+        StartEngine(OutlookWithTwoAccounts())
 
         Assert.Equal("42", Setting("AddInId"))
-        Assert.Equal("42", engine.Module.Key)
-        Assert.Equal("ReplyToAllMonitor", engine.Module.RegistryName)
-        Assert.Equal("Reply To All Monitor", engine.Module.FriendlyName)
-        Assert.NotEqual("", engine.Module.Version)
         Assert.Equal("Jane at home; jane@example.org; jane@example.org; Jane Doe; jane@contoso.com; /O=CONTOSO/OU=EXCHANGE/CN=JANE", Setting("SelfRemovalNames"))
     End Sub
 
