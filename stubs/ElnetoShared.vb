@@ -85,7 +85,8 @@ Namespace ElnetoShared
         ''' <summary>Appends a dated line to the log file: the setting LogFilePathName (section
         ''' ElnetoSoftware), else ElnetoSoftwareLog.txt in the data folder. The callers' flag changes nothing here.</summary>
         Public Sub SaveMessage(section As String, functionName As String, message As String, flag As Boolean)
-            Dim logFile As String = GetSetting(YSUtil_GetAppTitle(), "ElnetoSoftware", "LogFilePathName", YSUtil_GetAppDataFolder() & "ElnetoSoftwareLog.txt")
+            Dim logFile As String = GetSetting(YSUtil_GetAppTitle(), "ElnetoSoftware", "LogFilePathName", "")
+            If logFile = "" Then logFile = YSUtil_GetAppDataFolder() & "ElnetoSoftwareLog.txt"
             File.AppendAllText(logFile, $"{Now:yyyy-MM-dd HH:mm:ss} [{section}] {functionName}: {message}{Environment.NewLine}")
         End Sub
     End Class

@@ -6,7 +6,6 @@ Public Class ClickTests
     Inherits ModuleTest
 
     Private Const Budget As String = "message Inbox | Budget | Ravi Patel | Jane Doe; Mia Wong | Tom Berg | Jane Doe | jane.doe@contoso.com"
-    Private Const Prompt As String = "Reply To All Monitor|Are you sure you want to reply to all?|Yes|No"
 
     <Fact>
     Public Sub ReplyAllOnTheSelectedItemPromptsAndNoCancelsIt()

@@ -1,11 +1,7 @@
-Imports System.IO
-Imports ElnetoShared
-
 ''' <summary>Jobs 2, 10 and 11: the reply-to-all confirmation from the engine's buttons, menus and messages.</summary>
 Public Class ConfirmationTests
     Inherits ModuleTest
 
-    Public Const Prompt As String = "Reply To All Monitor|Are you sure you want to reply to all?|Yes|No"
     Private Const ToThree As String = "message Inbox | Budget | Ravi Patel | Jane Doe; Mia Wong | Tom Berg | Jane Doe | jane.doe@contoso.com"
     Private Const ToOne As String = "message Inbox | Lunch | Ravi Patel | Jane Doe | | Jane Doe | jane.doe@contoso.com"
 
@@ -99,7 +95,7 @@ Public Class ConfirmationTests
             Assert.Equal(listed <> "", desk.Engine.ButtonAction(1))
             Assert.Equal(If(listed = "", 0, 1), user.Seen.Count)
         End Using
-        If listed <> "" Then Assert.Contains(">" & listed & "<", File.ReadAllText(CYSUtil.YSUtil_GetAppDataFolder() & "WarningPrompt-ReplyToAllMonitor.html"))
+        If listed <> "" Then Assert.Contains(">" & listed & "<", Page())
     End Sub
 
     ''' <summary>The list settings (joined by "&amp;"): True where the confirmation asks.</summary>

@@ -29,6 +29,14 @@ Public Module Host
         Return GetSetting(AppTitle, Section, key, "")
     End Function
 
+    ''' <summary>The reply-to-all confirmation as the user sees it.</summary>
+    Public Const Prompt As String = "Reply To All Monitor|Are you sure you want to reply to all?|Yes|No"
+
+    ''' <summary>The page the HTML prompt last wrote (EditorContentsLocation's default).</summary>
+    Public Function Page() As String
+        Return IO.File.ReadAllText(ElnetoShared.CYSUtil.YSUtil_GetAppDataFolder() & "WarningPrompt-ReplyToAllMonitor.html")
+    End Function
+
     ''' <summary>The engine stand-in, loading the module by its ProgId over this Outlook.</summary>
     Public Function StartEngine(app As Application) As Engine
         Return New Engine(app, "CReplyToAllMonitor_NET.CReplyToAllMonitor")

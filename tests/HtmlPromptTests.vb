@@ -1,15 +1,10 @@
 Imports System.IO
-Imports ElnetoShared
 
 ''' <summary>Job 9: the HTML prompt.</summary>
 Public Class HtmlPromptTests
     Inherits ModuleTest
 
     Private Const Budget As String = "message Inbox | Budget | Ravi Patel | Jane Doe; Mia Wong; ann@example.org; bo@example.org | Tom Berg; <cy>@example.org | Jane Doe | jane.doe@contoso.com"
-
-    Private Shared Function Page() As String
-        Return File.ReadAllText(CYSUtil.YSUtil_GetAppDataFolder() & "WarningPrompt-ReplyToAllMonitor.html")
-    End Function
 
     <Fact>
     Public Sub OutsideRecipientsAreListedInTheHtmlPromptAndNoCancels()

@@ -22,7 +22,7 @@ Public Class InspectorTests
 
         Using user As New User("No")
             CType(desk.Message(2).ReplyAll(), OutlookItem).Display()
-            Assert.Equal({ConfirmationTests.Prompt}, user.Seen)
+            Assert.Equal({Prompt}, user.Seen)
         End Using
         Assert.Equal({"RE: Offsite"}, desk.Displayed())
         Engine.Pump(300)
@@ -41,7 +41,7 @@ Public Class InspectorTests
 
         Using user As New User("No")
             Assert.Null(reply.Click("ReplyAll"))
-            Assert.Equal({ConfirmationTests.Prompt}, user.Seen)
+            Assert.Equal({Prompt}, user.Seen)
         End Using
     End Sub
 
@@ -72,7 +72,7 @@ Public Class InspectorTests
 
         Using user As New User("Yes")
             desk.Message(2).Display()
-            Assert.Equal({ConfirmationTests.Prompt}, user.Seen)
+            Assert.Equal({Prompt}, user.Seen)
         End Using
     End Sub
 

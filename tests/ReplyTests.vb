@@ -72,6 +72,6 @@ Public Class ReplyTests
             Assert.True(desk.Engine.ButtonAction(3))
             Assert.Equal({"ReplyToAllMonitor|No|Yes"}, user.Seen)
         End Using
-        Assert.Contains(text, IO.File.ReadAllText(ElnetoShared.CYSUtil.YSUtil_GetAppDataFolder() & "WarningPrompt-ReplyToAllMonitor.html"))
+        Assert.Contains(text, Page())
     End Sub
 End Class

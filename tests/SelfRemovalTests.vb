@@ -19,7 +19,7 @@ Public Class SelfRemovalTests
 
         Using user As New User("Yes")
             Assert.True(desk.Engine.ButtonAction(1))
-            Assert.Equal({ConfirmationTests.Prompt}, user.Seen)
+            Assert.Equal({Prompt}, user.Seen)
         End Using
         Dim reply = CType(desk.Outlook.ActiveInspector.CurrentItem, OutlookItem)
         Assert.Equal({"RE: Budget"}, desk.Displayed())
