@@ -537,7 +537,6 @@ ProcError:
                 mRset = mTbl.ExecSQL("SELECT FullName, ""http://schemas.microsoft.com/mapi/proptag/0x3003001E"", ""http://schemas.microsoft.com/mapi/proptag/0x39000003"" As IsDL, EntryID FROM AddressEntries")
 
                 lastLineNumber = 110
-                mRset.MoveFirst()
 
                 lastLineNumber = 112
                 For cntr = 0 To searchKeywords.PhraseCount() - 1
@@ -545,6 +544,7 @@ ProcError:
                     ' quotes are doubled for the ADO filter syntax. Only FullName is searched,
                     ' so the address phrase matches only a member whose display name is that
                     ' address.
+                    mRset.MoveFirst()
                     mRset.Find("FullName LIKE '" & Replace(searchKeywords.PhraseItem(cntr), "'", "''") & "'")
                     If Not mRset.EOF Then
                         fFoundMe = True

@@ -67,6 +67,19 @@ Public Class BccTests
     End Sub
 
     <Fact>
+    Public Sub AListHoldingTheUserUnderHerReceivedByAddressSparesTheWarning()
+        SetSetting("Enabled", "0")
+        Dim desk As New Desk("private Home | Ravi Patel; jane@example.org",
+                             "message Inbox | S | Tom Berg | Home | Mia Wong | Jane at home | jane@example.org")
+        desk.Outlook.ActiveExplorer().Select(desk.Message(1))
+
+        Using user As New User("No")
+            Assert.False(desk.Engine.ButtonAction(1))
+            Assert.Empty(user.Seen)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TheHtmlWarningFlashesWhenWantedAndNoCancels()
         SetSetting("DisplayStyleWanted", "HTML")
         SetSetting("FlashWindowBCC", "True")
