@@ -602,6 +602,7 @@ ErrorHandler:
                 For idx As Integer = 1 To itemCount
                     Dim olItem As Object = olSelection(idx)
 
+                    m_checkSelfRemoval = True
                     Dim success = HandleReplyToAll(olItem)
 
                     olItem = Nothing

@@ -27,6 +27,18 @@ Public Class SelfRemovalTests
     End Sub
 
     <Fact>
+    Public Sub EachSelectedMessageGetsTheModulesReplyToAllWithoutTheUser()
+        SetSetting("Enabled", "0")
+        Dim desk As New Desk("message Inbox | Budget | Ravi Patel | Jane Doe; Mia Wong | | Jane Doe | jane.doe@contoso.com",
+                             "message Inbox | Offsite | Mia Wong | Jane Doe; Tom Berg | | Jane Doe | jane.doe@contoso.com")
+        desk.Outlook.ActiveExplorer().Select(desk.Message(1), desk.Message(2))
+
+        Assert.True(desk.Engine.ButtonAction(1))
+        Assert.Equal({"RE: Budget", "RE: Offsite"}, desk.Displayed())
+        Assert.Equal({"Ravi Patel; Mia Wong", "Mia Wong; Tom Berg"}, desk.Outlook.Inspectors.Select(Function(inspector) Recipients(CType(inspector.CurrentItem, OutlookItem))))
+    End Sub
+
+    <Fact>
     Public Sub EveryAddressOfTheUserGoesAndTheOthersStay()
         SetSetting("Enabled", "0")
         Dim desk As New Desk(
