@@ -380,11 +380,12 @@ errHandler:
                         step_Renamed = 102
                     Else
                         ' step_Renamed is reused here to hold the last verb value read from the
-                        ' item. If the item has no such property, GetProperty raises an error,
-                        ' which jumps to errHandler and also skips the reset of
-                        ' m_alreadyAskedUser.
+                        ' item. An item without that property (never answered) keeps 0: no
+                        ' last verb.
+                        On Error Resume Next
                         step_Renamed =
                             temp.PropertyAccessor.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x10810003")
+                        On Error GoTo errHandler
                         WriteToLog("YSOpenInspector", "LastVerbExecuted: " & step_Renamed)
                     End If
 

@@ -45,6 +45,17 @@ Public Class InspectorTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AMessageNeverAnsweredOpensWatchedAndItsReplyAllAsks()
+        Dim desk = DeskWith("Inbox | Offsite | Mia Wong | Jane Doe; Ravi Patel | | Jane Doe | jane.doe@contoso.com")
+
+        Using user As New User("No")
+            desk.Message(2).Display()
+            Assert.Null(desk.Message(2).Click("ReplyAll"))
+            Assert.Equal({Prompt}, user.Seen)
+        End Using
+    End Sub
+
     ''' <summary>Unsent replies to all (last verb 103) in the Outbox that do not ask.</summary>
     <Theory>
     <InlineData("", "Drafts | Offsite | | Ravi Patel; Mia Wong | | | | IPM.Note | 103")>
