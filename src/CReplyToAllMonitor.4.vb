@@ -418,10 +418,10 @@ Partial Public Class CReplyToAllMonitor
 
             If reason = 2 Then
                 If DisplayWanted = "HTML" Then
-                    ' With HTML display and outside domains, the outside-domain message replaces
+                    ' With HTML display and outside domains, a set outside-domain message replaces
                     ' the general one. It is then placed into the %ConfirmationMessage% template
                     ' below.
-                    confirmMsg = GetSetting(YSUtil_GetAppTitle, m_section, "MessageOD", "<span style=""color:Black;font-size:13.00pt;font-family:Calibri;font-weight:bold;text-align:left;"">%ConfirmationMessage%</span><br>")
+                    confirmMsg = GetSetting(YSUtil_GetAppTitle, m_section, "MessageOD", confirmMsg)
                 End If
             End If
 

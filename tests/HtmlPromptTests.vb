@@ -6,12 +6,15 @@ Public Class HtmlPromptTests
 
     Private Const Budget As String = "message Inbox | Budget | Ravi Patel | Jane Doe; Mia Wong; ann@example.org; bo@example.org | Tom Berg; <cy>@example.org | Jane Doe | jane.doe@contoso.com"
 
-    <Fact>
-    Public Sub OutsideRecipientsAreListedInTheHtmlPromptAndNoCancels()
+    ''' <summary>A set MessageOD replaces the confirmation message.</summary>
+    <Theory>
+    <InlineData("Some recipients are outside Contoso.", "Some recipients are outside Contoso.")>
+    <InlineData("", "Are you sure you want to reply to all?")>
+    Public Sub OutsideRecipientsAreListedInTheHtmlPromptAndNoCancels(messageOD As String, message As String)
         SetSetting("DisplayStyleWanted", "HTML")
         SetSetting("OutsideDomainsWanted", "1")
         SetSetting("OutsideDomains", "contoso.com")
-        SetSetting("MessageOD", "Some recipients are outside Contoso.")
+        If messageOD <> "" Then SetSetting("MessageOD", messageOD)
         Dim desk As New Desk(Budget)
         desk.Outlook.ActiveExplorer().Select(desk.Message(1))
 
@@ -21,7 +24,8 @@ Public Class HtmlPromptTests
         End Using
         Dim html = Page()
         Assert.Contains("Reply To All?", html)
-        Assert.Contains("Some recipients are outside Contoso.", html)
+        Assert.Contains(message, html)
+        Assert.DoesNotContain("%ConfirmationMessage%", html)
         Assert.Contains("ann@example.org<BR />bo@example.org<BR />tom@fabrikam.com<BR />&lt;cy&gt;@example.org<BR />and others...", html)
         Assert.Contains(Path.Combine("Images", "Image-Warning.png"), html.Replace("\", "/").Replace("/", Path.DirectorySeparatorChar))
     End Sub
