@@ -4,7 +4,8 @@ Option Explicit On
 #Disable Warning BC42021 ' Interop type 'Explorer' cannot be embedded.
 #Disable Warning BC42021 ' Interop type 'Inspector' cannot be embedded.
 ''' <summary>
-''' Holds one inspector and one timer. Calling SetApplicationTimer again replaces both.
+''' Holds one inspector and one timer. Calling SetApplicationTimer again stops the timer and
+''' replaces both.
 ''' </summary>
 Module Timer_InspectorClose
 
@@ -22,11 +23,13 @@ Module Timer_InspectorClose
         m_olInsp = Nothing
         m_olInsp = olInsp
 
+        If Not m_timer Is Nothing Then m_timer.StopTimer()
         m_timer = New ElnetoTimers.COutlookTimer
         m_timer.CallerSection = m_section
         m_timer.CallerFriendlyName = m_friendlyName
         m_timer.Interval = refreshFrequency
         m_timer.StartTimer()
+        SetApplicationTimer = True
     End Function
 
     Public Function KillApplicationTimer() As Boolean
@@ -72,6 +75,8 @@ Module Timer_InspectorClose
 error_handler:
 
         msg = "Error occurred.  Reason: " & Err.Description
+        ' Stopped before the box, whose wait would let the timer tick into the error again.
+        Call KillApplicationTimer()
         ElnetoShared.CYSUtil.YSUtil_MsgBox(msg, Nothing, "ReplyToAllMonitorTimerOccurred")
 
     End Sub

@@ -328,8 +328,9 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public ReadOnly Property CurrentItem As Object
 
-        ''' <summary>The window goes unless the item's Close event cancels.</summary>
+        ''' <summary>The window goes unless the item's Close event cancels; an error once it is gone.</summary>
         Public Sub Close(SaveMode As OlInspectorClose)
+            If Not m_application.Inspectors.Contains(Me) Then Throw New COMException("The window has already been closed.")
             Dim cancel As Boolean = False
             CType(CurrentItem, OutlookItem).RaiseItemEvent("Close", Nothing, cancel)
             If Not cancel Then m_application.Hide(Me)

@@ -30,6 +30,18 @@ Public Class InspectorTests
     End Sub
 
     <Fact>
+    Public Sub AnInspectorTheUserClosedFirstGivesOneErrorBoxAndTheTimerStops()
+        Dim desk = DeskWith("Inbox | Offsite | Mia Wong | Jane Doe; Ravi Patel | | Jane Doe | jane.doe@contoso.com")
+
+        Using user As New User("No", "OK")
+            CType(desk.Message(2).ReplyAll(), OutlookItem).Display()
+            desk.Outlook.ActiveInspector.Close(Microsoft.Office.Interop.Outlook.OlInspectorClose.olDiscard)
+            Engine.Pump(1000)
+            Assert.Equal({Prompt, "ReplyToAllMonitorTimerOccurred|Error occurred.  Reason: The window has already been closed.|OK"}, user.Seen)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AfterYesTheReplyStaysAndIsWatched()
         Dim desk = DeskWith("Inbox | Offsite | Mia Wong | Jane Doe; Ravi Patel | | Jane Doe | jane.doe@contoso.com")
         Dim reply = CType(desk.Message(2).ReplyAll(), OutlookItem)
