@@ -54,8 +54,8 @@ Friend Class frmSimpleYesNoPrompt
 
     Public Function Ask(ByRef confirmationMessage As String, ByRef values As MsgBoxStyle, ByRef friendlyName As String) As MsgBoxResult
         ' Up to three recipients are listed one per line; with four or more, the first three are
-        ' shown followed by "and others...".
-        If m_externalRecipientsList IsNot Nothing Then
+        ' shown followed by "and others...". An empty list hides them, as Nothing does.
+        If m_externalRecipientsList IsNot Nothing AndAlso m_externalRecipientsList.Count > 0 Then
             If m_externalRecipientsList.Count = 1 Then
                 lblWarning.Text = m_externalRecipientsList(0)
             ElseIf m_externalRecipientsList.Count = 2 Then

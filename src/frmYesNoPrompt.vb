@@ -57,10 +57,9 @@ Friend Class frmYesNoPrompt
 
     Public Function Ask(ByRef confirmationMessage As String, ByRef values As MsgBoxStyle, ByRef friendlyName As String) As MsgBoxResult
 
-        ' Nothing hides both warning labels. A list that is set must hold at least one name, since
-        ' every branch reads item 0. With four or more names, only the first three are listed,
-        ' followed by "and others...".
-        If Not m_externalRecipientsList Is Nothing Then
+        ' Nothing or an empty list hides both warning labels. With four or more names, only the
+        ' first three are listed, followed by "and others...".
+        If Not m_externalRecipientsList Is Nothing AndAlso m_externalRecipientsList.Count > 0 Then
             lblWarning.Visible = True
             If m_externalRecipientsList.Count = 1 Then
                 lblWarning.Text = m_externalRecipientsList(0)
@@ -109,7 +108,7 @@ Friend Class frmYesNoPrompt
 ' Load errors are shown but not rethrown, so the dialog still opens.
 Form_Load_Error:
 
-        Call ElnetoShared.CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "ReplyToAllMonitor.frmYesNoPrompt.Form_Load")
+        Call ElnetoShared.CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "ReplyToAllMonitor.frmYesNoPrompt.Form_Load")
 
     End Sub
 

@@ -24,6 +24,15 @@ Public Class FormTests
         Assert.Equal(MsgBoxResult.No, Ask(formName, Nothing).Result)
     End Sub
 
+    <Theory>
+    <InlineData("frmSimpleYesNoPrompt")>
+    <InlineData("frmYesNoPrompt")>
+    Public Sub AnEmptyRecipientListIsNotShownAndTheDialogStillAsks(formName As String)
+        Dim asked = Ask(formName, "Yes", New ObjectModel.Collection(Of String))
+        Assert.Equal(MsgBoxResult.Yes, asked.Result)
+        Assert.Equal(Ask(formName, "Yes").Seen, asked.Seen)
+    End Sub
+
     <Fact>
     Public Sub TheYesNoPromptListsThreeRecipientsAndOthers()
         Dim recipients As New ObjectModel.Collection(Of String) From {"a@example.org", "b@example.org", "c@example.org", "d@example.org"}
