@@ -97,7 +97,9 @@ Partial Public Class CReplyToAllMonitor
 
                 recipName = ReceivedByEmailAddress
                 checkIndex = InStr(recipField, recipName, CompareMethod.Text)
-                If checkIndex Then
+                ' InStr finds an empty string at 1, so a message without the address goes on to the
+                ' name.
+                If checkIndex AndAlso recipName <> "" Then
                     WriteToLog(myProcName, "Found Address '" & recipName & "' in [" & recipField & "]")
                     Return False
                 End If
@@ -443,7 +445,7 @@ ProcError:
         ' Limits the table to one column, so nextRow(0) is the display name.
         myColumns(0) = PR_DISPLAY_NAME
         lastFieldNo = 26
-        Array.Copy(myColumns, theTable.Columns, myColumns.Length)
+        theTable.Columns = myColumns
 
         lastFieldNo = 28
         Dim fFound As Boolean = myFilter.FindFirst(True)

@@ -146,7 +146,7 @@ ErrorHandler:
 
         YSUtil_MsgBox(s, , "ReplyToAllMonitor.SearchForMeInListOfAddressEntries")
 
-        [me] = True
+        SearchForMeInListOfAddressEntries = True
     End Function
 
     ''' <summary>
@@ -223,10 +223,9 @@ ErrorHandler:
 
                             addressEntry = Nothing
 
-                            ' Each list recipient overwrites check, so the result follows the last
-                            ' list visited. Because the loop runs backwards, that is the list with
-                            ' the lowest index.
-                            check = (Not searchSuccess)
+                            ' A list holding the user clears check, and a later list without the
+                            ' user does not set it again.
+                            If searchSuccess Then check = False
 
                         End If
 

@@ -539,8 +539,18 @@ Namespace Redemption
         End Sub
 
         Public ReadOnly Property Filter As TableFilter
-        ''' <summary>The property tags GetRow returns, display name by default.</summary>
-        Public ReadOnly Property Columns As Object = New Object() {&H3001001E}
+        Private m_columns As Object() = {&H3001001E}
+
+        ''' <summary>The property tags GetRow returns, display name by default; reading gives a copy, as
+        ''' an array handed over COM is.</summary>
+        Public Property Columns As Object
+            Get
+                Return m_columns.Clone()
+            End Get
+            Set(value As Object)
+                m_columns = CType(value, IEnumerable).Cast(Of Object)().ToArray()
+            End Set
+        End Property
 
         ''' <summary>Runs "SELECT columns FROM table": FullName, EntryID or quoted proptag schema names
         ''' (display name 0x3001, email address 0x3003, display type 0x3900), each with an optional AS alias.</summary>
@@ -567,7 +577,7 @@ Namespace Redemption
         ''' <summary>The values of Columns at the row FindFirst found, Nothing past the end.</summary>
         Public Function GetRow() As Object
             If m_position < 0 OrElse m_position >= m_rows.Count Then Return Nothing
-            Return CType(Columns, Object()).Select(Function(tag) Value(m_rows(m_position), CInt(tag) >> 16)).ToArray()
+            Return m_columns.Select(Function(tag) Value(m_rows(m_position), CInt(tag) >> 16)).ToArray()
         End Function
 
         Friend Function Seek(restriction As RestrictionContent) As Boolean

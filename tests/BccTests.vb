@@ -9,11 +9,13 @@ Public Class BccTests
         SetSetting("BCCWarning", "1")
     End Sub
 
+    ''' <summary>Without the received-by address, the received-by name decides.</summary>
     <Theory>
-    <InlineData("No", True)>
-    <InlineData("Yes", False)>
-    Public Sub ABlindCopiedUserIsWarnedOnceAndNoCancels(answer As String, cancelled As Boolean)
-        Dim desk As New Desk(Blind)
+    <InlineData("No", True, "jane.doe@contoso.com")>
+    <InlineData("Yes", False, "jane.doe@contoso.com")>
+    <InlineData("No", True, "")>
+    Public Sub ABlindCopiedUserIsWarnedOnceAndNoCancels(answer As String, cancelled As Boolean, receivedByAddress As String)
+        Dim desk As New Desk(Blind.Replace("jane.doe@contoso.com", receivedByAddress))
         desk.Outlook.ActiveExplorer().Select(desk.Message(1))
 
         Using user As New User(answer)
@@ -80,9 +82,10 @@ Public Class BccTests
     End Sub
 
     <Fact>
-    Public Sub TheHtmlWarningFlashesWhenWantedAndNoCancels()
+    Public Sub TheHtmlWarningFlashesAndListsEveryRecipientWhenWantedAndNoCancels()
         SetSetting("DisplayStyleWanted", "HTML")
         SetSetting("FlashWindowBCC", "True")
+        SetSetting("DisplayOnlyExternalRecipientsWanted", "False")
         Dim desk As New Desk(Blind)
         desk.Outlook.ActiveExplorer().Select(desk.Message(1))
         Dim flashing As Boolean
@@ -92,5 +95,6 @@ Public Class BccTests
             Assert.Equal({"ReplyToAllMonitor|No|Yes"}, user.Seen)
         End Using
         Assert.True(flashing)
+        Assert.Contains(">Ravi Patel<BR />Mia Wong<BR />Tom Berg<", Page())
     End Sub
 End Class
