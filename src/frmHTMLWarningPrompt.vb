@@ -302,9 +302,8 @@ ErrorHandler:
         recipientsToDisplay = GetSetting(YSUtil_GetAppTitle(), "ReplyToAllMonitor", "RecipientsToDisplay", "<span style=""color:Black;font-size:10.00pt;font-family:Calibri;font-weight:normal;text-align:left;"">%EmailAddressesOnePerLine%</span>")
         fileContents = fileContents.Replace("%RecipientsToDisplay%", recipientsToDisplay)
 
-        ' The limit check runs after an address is appended, so up to max+1 addresses appear. For
-        ' example, with 3 and six addresses, indexes 0 to 3 are shown followed by "; ...". With
-        ' exactly four addresses, all four show and "; ..." is still added.
+        ' Up to max addresses appear, followed by "; ..." only when more are left out. For example,
+        ' with 3 and four addresses, indexes 0 to 2 are shown followed by "; ...".
         Dim maxAddressesToShow As Integer = GetSetting(YSUtil_GetAppTitle(), "ReplyToAllMonitor", "MaxAddressesToShow", 3)
         If fileContents.Contains("%EmailAddresses%") Then
             '       this is a single line display.  To be used when showing user the forwarded warning page.
@@ -314,7 +313,7 @@ ErrorHandler:
                 For loops = 0 To m_listOfExternalAddresses.Count - 1
                     If loops > 0 Then listOfRecipients = listOfRecipients & "; "
                     listOfRecipients = listOfRecipients & System.Net.WebUtility.HtmlEncode(m_listOfExternalAddresses(loops))
-                    If loops >= maxAddressesToShow Then
+                    If loops >= maxAddressesToShow - 1 AndAlso loops < m_listOfExternalAddresses.Count - 1 Then
                         listOfRecipients = listOfRecipients & "; ..."
                         Exit For
                     End If
@@ -333,7 +332,7 @@ ErrorHandler:
                 For loops = 0 To m_listOfExternalAddresses.Count - 1
                     If loops > 0 Then listOfRecipients = listOfRecipients & "<BR />"
                     listOfRecipients = listOfRecipients & System.Net.WebUtility.HtmlEncode(m_listOfExternalAddresses(loops))
-                    If loops >= maxAddressesToShow Then
+                    If loops >= maxAddressesToShow - 1 AndAlso loops < m_listOfExternalAddresses.Count - 1 Then
                         listOfRecipients = listOfRecipients & "<BR />and others..."
                         Exit For
                     End If
@@ -361,7 +360,9 @@ ErrorHandler:
         Call WriteToLog("frmHTMLWarningPrompt", "URL: " & editorContentsFileLocation)
         url = New Uri(editorContentsFileLocation)
 
-        WebBrowser1.Navigate(url)
+        ' A page that could not be written is not shown, since the file left there holds an
+        ' earlier warning.
+        If writeOK Then WebBrowser1.Navigate(url)
         ' Only -1 starts flashing. With 500 ms ticks and the stop in Timer1_Tick, the title
         ' flashes for about five seconds.
         If m_StartFlashTime = -1 Then

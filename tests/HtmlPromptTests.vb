@@ -4,7 +4,7 @@ Imports System.IO
 Public Class HtmlPromptTests
     Inherits ModuleTest
 
-    Private Const Budget As String = "message Inbox | Budget | Ravi Patel | Jane Doe; Mia Wong; ann@example.org; bo@example.org | Tom Berg; <cy>@example.org | Jane Doe | jane.doe@contoso.com"
+    Private Const Budget As String = "message Inbox | Budget | Ravi Patel | Jane Doe; Mia Wong; ann@example.org; <cy>@example.org | Tom Berg; bo@example.org | Jane Doe | jane.doe@contoso.com"
 
     ''' <summary>A set MessageOD replaces the confirmation message.</summary>
     <Theory>
@@ -26,7 +26,8 @@ Public Class HtmlPromptTests
         Assert.Contains("Reply To All?", html)
         Assert.Contains(message, html)
         Assert.DoesNotContain("%ConfirmationMessage%", html)
-        Assert.Contains("ann@example.org<BR />bo@example.org<BR />tom@fabrikam.com<BR />&lt;cy&gt;@example.org<BR />and others...", html)
+        Assert.Contains(">ann@example.org<BR />&lt;cy&gt;@example.org<BR />tom@fabrikam.com<BR />and others...<", html)
+        Assert.DoesNotContain("bo@example.org", html)
         Assert.Contains(Path.Combine("Images", "Image-Warning.png"), html.Replace("\", "/").Replace("/", Path.DirectorySeparatorChar))
     End Sub
 
