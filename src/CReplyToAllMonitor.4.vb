@@ -62,9 +62,9 @@ Partial Public Class CReplyToAllMonitor
 
             wantedString2 = Registry.GetString("MultipleRecipientsPrompt", "It appears that there are multiple recipients on this message.  Are you sure you want to reply to just the sender?")
             SaveSetting(YSUtil_GetAppTitle, m_section, "MultipleRecipientsPrompt", wantedString2)
-
-            Registry.CloseKey()
         End If
+
+        Registry.CloseKey()
 
         Registry = Nothing
 
@@ -115,6 +115,7 @@ Partial Public Class CReplyToAllMonitor
                     ' An existing log in the new folder is kept, and the old log is copied only
                     ' when none is there yet.
                     If Not File.Exists(newFolderLocation + "ElnetoSoftwareLog.txt") Then
+                        Directory.CreateDirectory(newFolderLocation)
                         File.Copy(fileList.FolderName + fileList.FileName(counter), newFolderLocation + "ElnetoSoftwareLog.txt", True)
                     End If
                 End If
@@ -125,7 +126,7 @@ Partial Public Class CReplyToAllMonitor
             Next
 
             iErrorNumber = 14
-            If File.Exists(customFolder) Then
+            If Directory.Exists(customFolder) Then
                 Directory.Delete(customFolder, True)
             End If
         End If

@@ -39,17 +39,20 @@ Partial Public Class CReplyToAllMonitor
 
         ' An empty address list skips the loop and removes nothing.
         myUserAddressesList = m_currentUserAddresses.Split(delimStrings, StringSplitOptions.RemoveEmptyEntries)
+        ' Padded with the separator, so every entry, the first and the last too, stands between
+        ' two separators and only whole entries match.
+        listOfRecipients = "; " & listOfRecipients & "; "
         For i = myUserAddressesList.GetLowerBound(0) To myUserAddressesList.GetUpperBound(0)
-            myUserAddress = myUserAddressesList(i) & "; "
+            myUserAddress = "; " & myUserAddressesList(i) & "; "
             WriteToLog("GetListOfRecipients", "Looking for: " & myUserAddress)
-            ' Each of the user's entries is removed with its trailing separator first, then bare,
-            ' which catches the last entry in the list. The removal is a case-sensitive substring
-            ' replace.
-            listOfRecipients = listOfRecipients.Replace(myUserAddress, "")
+            ' Each of the user's entries is removed with one of its separators, case-sensitively.
+            ' Two such entries side by side share a separator, so the second pass takes the one
+            ' the first stepped over.
+            listOfRecipients = listOfRecipients.Replace(myUserAddress, "; ")
 
             myUserAddress = myUserAddressesList(i)
             WriteToLog("GetListOfRecipients", "Looking for: " & myUserAddress)
-            listOfRecipients = listOfRecipients.Replace(myUserAddress, "")
+            listOfRecipients = listOfRecipients.Replace("; " & myUserAddress & "; ", "; ")
         Next
         WriteToLog("GetListOfRecipients", "ListOfRecipients: " & listOfRecipients)
 

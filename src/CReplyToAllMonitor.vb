@@ -286,12 +286,12 @@ ErrorHandler:
 
             olApp = m_engine.olApp
             olNameSpace = olApp.GetNamespace("MAPI")
-            ' GetItemFromID resolves the EntryId across the MAPI session. The result is cast to
-            ' MailItem, so only mail items reach the confirmation dialog.
-            olMailItem = CType(olNameSpace.GetItemFromID(olEntryId), MailItem)
+            ' GetItemFromID resolves the EntryId across the MAPI session. Any other item than a
+            ' MailItem gives Nothing, so only mail items reach the confirmation dialog.
+            olMailItem = TryCast(olNameSpace.GetItemFromID(olEntryId), MailItem)
 
-            ' A missing item answers with error text rather than "Allow" or "Deny", so the engine
-            ' gets neither decision.
+            ' An item that is not mail answers with error text rather than "Allow" or "Deny", so
+            ' the engine gets neither decision.
             If olMailItem Is Nothing = False Then
                 myRDOMailItem = FetchRDOMail(olMailItem)
 

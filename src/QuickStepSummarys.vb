@@ -64,7 +64,7 @@ Public Class CQuickStepSummarys
     ''' <summary>
     ''' Returns True for the first summary whose subject equals the message subject and whose
     ''' recipient count equals the message's. Each message recipient must also match one of its
-    ''' recipients. Any error is shown in a message box and the current retVal is returned.
+    ''' recipients. Any error is shown in a message box and False is returned.
     ''' </summary>
     Public Function Compare(ByRef emailSubject As String,
                             ByRef olRecipients As Microsoft.Office.Interop.Outlook.Recipients) As Boolean
@@ -143,6 +143,7 @@ Exit_Proc:
 PROC_ERR:
         Dim myMsg As String = "Error occurred at line " & lineNumber & ".  Reason: " & Err.Description
         YSUtil_MsgBox(myMsg, MsgBoxResult.Ok, "QuickStepSummarys.Compare")
+        retVal = False
         GoTo Exit_Proc
 
     End Function
