@@ -33,39 +33,26 @@ Partial Public Class CReplyToAllMonitor
         WriteToLog("GetListOfRecipients", "Raw ListOfRecipients: " & listOfRecipients)
 
         Dim myUserAddressesList As String()
-        Dim myUserAddress As String
         Dim i As Integer
         Dim Location As Integer
 
-        ' An empty address list skips the loop and removes nothing.
+        ' An empty address list removes nothing.
         myUserAddressesList = m_currentUserAddresses.Split(delimStrings, StringSplitOptions.RemoveEmptyEntries)
-        ' Padded with the separator, so every entry, the first and the last too, stands between
-        ' two separators and only whole entries match.
-        listOfRecipients = "; " & listOfRecipients & "; "
-        For i = myUserAddressesList.GetLowerBound(0) To myUserAddressesList.GetUpperBound(0)
-            myUserAddress = "; " & myUserAddressesList(i) & "; "
-            WriteToLog("GetListOfRecipients", "Looking for: " & myUserAddress)
-            ' Each of the user's entries is removed with one of its separators, case-sensitively.
-            ' Two such entries side by side share a separator, so the second pass takes the one
-            ' the first stepped over.
-            listOfRecipients = listOfRecipients.Replace(myUserAddress, "; ")
-
-            myUserAddress = myUserAddressesList(i)
-            WriteToLog("GetListOfRecipients", "Looking for: " & myUserAddress)
-            listOfRecipients = listOfRecipients.Replace("; " & myUserAddress & "; ", "; ")
-        Next
-        WriteToLog("GetListOfRecipients", "ListOfRecipients: " & listOfRecipients)
+        WriteToLog("GetListOfRecipients", "Looking for: " & m_currentUserAddresses)
 
         Dim recipientAddress As String
 
         RecipientList = New Collection(Of String)
-        ' Empty pieces left by the removals are dropped. E.g. "A; Me; B" with the user "Me"
-        ' becomes "A; B", giving the entries A and B.
+        ' Each entry that is one of the user's, whole and case-sensitively, is left out, so a name
+        ' that only contains one is kept. E.g. "A; Me; B" with the user "Me" gives the entries A
+        ' and B.
         Dim recipients() As String = listOfRecipients.Split(delimStrings, StringSplitOptions.RemoveEmptyEntries)
         For i = recipients.GetLowerBound(0) To recipients.GetUpperBound(0)
             recipientAddress = recipients(i)
-            RecipientList.Add(recipientAddress)
-            WriteToLog("GetListOfRecipients", "Adding: " & recipientAddress)
+            If Array.IndexOf(myUserAddressesList, recipientAddress) < 0 Then
+                RecipientList.Add(recipientAddress)
+                WriteToLog("GetListOfRecipients", "Adding: " & recipientAddress)
+            End If
         Next
         WriteToLog("GetListOfRecipients", "RecipientList.Count: " & CStr(RecipientList.Count))
 

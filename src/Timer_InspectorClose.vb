@@ -21,9 +21,9 @@ Module Timer_InspectorClose
         WriteToLog(functionName, msg)
 
         m_olInsp = Nothing
+        Call KillApplicationTimer()
         m_olInsp = olInsp
 
-        If Not m_timer Is Nothing Then m_timer.StopTimer()
         m_timer = New ElnetoTimers.COutlookTimer
         m_timer.CallerSection = m_section
         m_timer.CallerFriendlyName = m_friendlyName
