@@ -1,31 +1,17 @@
 Option Strict Off
 Option Explicit On
 
-Imports ReplyToAllMonitor.ErrorHandlerShared
 Imports ElnetoShared.CYSUtil
 Imports ADODB
 Imports Microsoft.Office.Interop.Outlook
 Imports Redemption
 Imports ElnetoInterfaceEngine
 Imports ElnetoShared
-Imports ElnetoShared.CLogUtil
 Imports hk = HookLibrary
 
 Partial Public Class CReplyToAllMonitor
     Implements IModuleAPI
 
-
-#Region "START OF FRAMEWORK CODE"
-
-#Region "   Startup, Shutdown and Fields Used"
-
-#Region "       Framework Declarations"
-
-#End Region
-
-#End Region
-
-#End Region
 
 #Region "   BCC Warning Methods"
 

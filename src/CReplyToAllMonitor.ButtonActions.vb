@@ -3,7 +3,6 @@ Option Explicit On
 Imports Redemption
 Imports System.Windows.Forms
 Imports ReplyToAllMonitor.GlobalShared
-Imports ReplyToAllMonitor.GlobalVariables
 Imports ElnetoInterfaceEngine
 Imports ElnetoInterfaceEngine.EventSelectors
 Imports ElnetoShared.CYSUtil

@@ -2,7 +2,6 @@ Imports ElnetoInterfaceEngine
 Imports Microsoft.Office.Interop
 Imports System.Runtime.InteropServices
 
-Imports GlobalShared
 Imports ElnetoShared
 Imports ElnetoTimers
 Imports Redemption

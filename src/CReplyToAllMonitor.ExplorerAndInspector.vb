@@ -11,7 +11,6 @@ Imports ElnetoShared.CKeywords
 Imports ElnetoShared.CYSUtil
 Imports ElnetoInterfaceEngine.IEngineAPI
 Imports System.Collections.Generic
-Imports GlobalShared.GlobalShared
 
 Partial Public Class CReplyToAllMonitor
     Implements ElnetoInterfaceEngine.IModuleAPI

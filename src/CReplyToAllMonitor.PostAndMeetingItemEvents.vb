@@ -1,10 +1,6 @@
 Imports System.Runtime.InteropServices
-Imports ElnetoShared.CYSAPIHelper
-Imports ElnetoShared.CYSLoginAPIHelper
-Imports ElnetoShared.CReplyToAllMonitorSet
 Imports ElnetoShared.CYSUtil
 Imports Microsoft.Office.Interop.Outlook
-Imports WrapOutlookItemWithExcludeEvents = ElnetoShared.CYSAPIHelper.WrapOutlookItemWithExcludeEvents
 Imports ElnetoTimers
 Imports System.Windows.Forms
 

@@ -6,9 +6,6 @@ Imports System.Collections.ObjectModel
 Imports Redemption
 Imports ElnetoShared
 Imports ElnetoShared.CYSUtil
-Imports ElnetoShared.FileUtils
-Imports ElnetoShared.Elneto
-Imports ElnetoShared.Windows_API
 Imports C1.Win.C1Input
 Imports System.Windows.Forms
 Imports Outlook = Microsoft.Office.Interop.Outlook

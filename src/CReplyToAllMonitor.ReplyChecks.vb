@@ -9,7 +9,6 @@ Imports System.Threading
 Imports Microsoft.Win32
 Imports System.Runtime.InteropServices
 Imports ElnetoShared
-Imports stdole
 Imports System.Collections.Generic
 Imports ADODB
 Imports Microsoft.VisualBasic.ApplicationServices
@@ -18,9 +17,6 @@ Imports Redemption
 Partial Public Class CReplyToAllMonitor
 
     Implements ElnetoInterfaceEngine.IModuleAPI
-
-#Disable Warning IDE0044 ' Add readonly modifier
-#Enable Warning IDE0044 ' Add readonly modifier
 
     ''' <summary>
     ''' Walks the members of the address entry with the given ID. Entries whose list type is 1 or 5

@@ -7,7 +7,6 @@ Imports System.IO
 Imports System.Collections.ObjectModel
 Imports System.Timers
 Imports ElnetoShared.CYSUtil
-Imports ElnetoShared.Extensions
 Imports Outlook = Microsoft.Office.Interop.Outlook
 
 Partial Public Class CReplyToAllMonitor

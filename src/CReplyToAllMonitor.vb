@@ -6,7 +6,6 @@ Imports Redemption
 Imports System.Runtime.InteropServices.Marshal
 Imports Microsoft.Win32
 Imports ElnetoShared
-Imports GlobalShared
 Imports System.Threading
 Imports System.ComponentModel
 Imports System.Collections.ObjectModel
