@@ -31,7 +31,7 @@ Partial Public Class CReplyToAllMonitor
         Dim myRDOAccountAddress As RDOAddressEntry
         Dim counter As Integer
 
-        Dim step_Renamed As Integer
+        Dim currentStep As Integer
         Dim funcName As String
         Dim msgboxStyle As MsgBoxResult
 
@@ -60,7 +60,7 @@ Partial Public Class CReplyToAllMonitor
 
             m_engine.YSSubscribeToItemEvent(Me, EventSelectorType.esItemOpen, "", "")
 
-            step_Renamed = 2
+            currentStep = 2
 
             m_alreadyAskedUser = False
 
@@ -69,43 +69,43 @@ Partial Public Class CReplyToAllMonitor
             ' make sure the settings are in place
             EnsureSettings()
 
-            step_Renamed = 40
+            currentStep = 40
 
             olFolder = explorer.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderOutbox)
-            step_Renamed = m_addInId
+            currentStep = m_addInId
             m_outboxFolderEntryId = olFolder.EntryID
             olFolder = Nothing
-            step_Renamed = 60
+            currentStep = 60
 
             olSentFolder = explorer.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderSentMail)
-            step_Renamed = 62
+            currentStep = 62
 
             m_sentItemsFolderEntryId = olSentFolder.EntryID
-            step_Renamed = 64
+            currentStep = 64
             m_sentItemsFolderStoreId = olSentFolder.StoreID
 
             olSentFolder = Nothing
-            step_Renamed = 60
+            currentStep = 60
 
             olContactsFolder = explorer.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts)
-            step_Renamed = 62
+            currentStep = 62
 
             m_contactsFolderEntryId = olContactsFolder.EntryID
-            step_Renamed = 64
+            currentStep = 64
             m_contactsFolderStoreId = olContactsFolder.StoreID
 
             olSentFolder = Nothing
-            step_Renamed = 60
+            currentStep = 60
 
             olDraftsFolder = explorer.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderDrafts)
-            step_Renamed = 62
+            currentStep = 62
 
             m_draftsFolderEntryId = olDraftsFolder.EntryID
-            step_Renamed = 64
+            currentStep = 64
             m_draftsFolderStoreId = olDraftsFolder.StoreID
 
             olSentFolder = Nothing
-            step_Renamed = 80
+            currentStep = 80
 
             ' Only the first three explorers are kept for events; a fourth and later ones are not
             ' stored.
@@ -117,7 +117,7 @@ Partial Public Class CReplyToAllMonitor
                 m_olExplorer3 = explorer
             End If
 
-            step_Renamed = 100
+            currentStep = 100
 
             ' get the namespace
             olApp = m_engine.olApp
@@ -126,7 +126,7 @@ Partial Public Class CReplyToAllMonitor
             ' With the network available the addresses come from the live accounts and are saved;
             ' without it the last saved list is used.
             If My.Computer.Network.IsAvailable Then
-                step_Renamed = 110
+                currentStep = 110
 
                 m_myRDOSession = CreateObject("SSOutlook.SSRDOSession")
                 ' The RDO session is attached to Outlook's own MAPI session through MAPIOBJECT.
@@ -135,25 +135,25 @@ Partial Public Class CReplyToAllMonitor
                 colAccounts = m_myRDOSession.Accounts
                 m_currentUserAddresses = ""
 
-                step_Renamed = 120
+                currentStep = 120
 
                 ' RDO collections are 1-based; with no accounts the loop does nothing and the list
                 ' stays empty.
                 For counter = 1 To colAccounts.Count
-                    step_Renamed = 130
+                    currentStep = 130
 
                     oAcct = colAccounts.Item(counter)
                     myRDOAccountAddress = oAcct.CurrentUser
                     If Not myRDOAccountAddress Is Nothing Then
                         If m_currentUserAddresses = "" Then
                             ' current collection is empty...load 'em up
-                            step_Renamed = 140
+                            currentStep = 140
                             m_currentUserAddresses =
                                 myRDOAccountAddress.Name & "; " & myRDOAccountAddress.SMTPAddress & "; " &
                                 myRDOAccountAddress.Address
                         Else
                             ' current collection is NOT empty...append to it
-                            step_Renamed = 150
+                            currentStep = 150
                             ' Each later account is put in front: with accounts A then B the list
                             ' is "B name; B smtp; B addr; A name; A smtp; A addr".
                             m_currentUserAddresses =
@@ -167,7 +167,7 @@ Partial Public Class CReplyToAllMonitor
                     ' collect Primary Email Address & Exchange addresses here...
                 Next counter
 
-                step_Renamed = 160
+                currentStep = 160
 
                 ' refresh the core collection
                 m_addresses = New CKeywords
@@ -183,7 +183,7 @@ Partial Public Class CReplyToAllMonitor
                 ' Saved so the offline branch below can rebuild the same list.
                 SaveSetting(YSUtil_GetAppTitle(), m_section, "SelfRemovalNames", m_currentUserAddresses)
             Else
-                step_Renamed = 170
+                currentStep = 170
 
                 m_currentUserAddresses = GetSetting(YSUtil_GetAppTitle(), m_section, "SelfRemovalNames", "")
 
@@ -195,9 +195,9 @@ Partial Public Class CReplyToAllMonitor
                 m_addresses.KeywordList = m_currentUserAddresses
             End If
 
-            step_Renamed = 120
+            currentStep = 120
 
-            step_Renamed = 140
+            currentStep = 140
             m_quickStepSummarys = New CQuickStepSummarys
             Dim strVersion As String
             strVersion = olApp.Version
@@ -217,9 +217,9 @@ Partial Public Class CReplyToAllMonitor
         Exit Function
 
 errHandler:
-        ' step_Renamed values repeat across the folder lookups (60, 62, 64, 120, 140), so the
+        ' currentStep values repeat across the folder lookups (60, 62, 64, 120, 140), so the
         ' number shown identifies a group of steps rather than one line.
-        msg = "Error occurred at line " & step_Renamed & ".  Reason: " & Err.Description
+        msg = "Error occurred at line " & currentStep & ".  Reason: " & Err.Description
         msgboxStyle = MsgBoxResult.Ok
         funcName = "ReplyToAllMonitor.ExplorerOpen"
         YSUtil_MsgBox(msg, msgboxStyle, funcName)
@@ -229,29 +229,21 @@ errHandler:
     '  called for every Outlook explorer that is closed
     Private Function IModuleAPI_YSExplorerClose(ByVal explorer As Outlook.Explorer) As Integer Implements ElnetoInterfaceEngine.IModuleAPI.YSExplorerClose
 
-        Dim functionReturnValue As Integer
-
-
-        Return functionReturnValue
+        Return 0
 
     End Function
 
     '  called for every Outlook explorer that is activated
     Private Function IModuleAPI_YSExplorerActivate(ByVal explorer As Outlook.Explorer) As Integer Implements ElnetoInterfaceEngine.IModuleAPI.YSExplorerActivate
 
-        Dim functionReturnValue As Integer
-
-
-        Return functionReturnValue
+        Return 0
 
     End Function
 
     '  called for every Outlook explorer that is Deactivated
     Private Function IModuleAPI_YSExplorerDeactivate(ByVal explorer As Outlook.Explorer) As Integer Implements ElnetoInterfaceEngine.IModuleAPI.YSExplorerDeactivate
 
-        Dim functionReturnValue As Integer
-
-        Return functionReturnValue
+        Return 0
 
     End Function
 
@@ -263,7 +255,7 @@ errHandler:
         Dim currentSubject As String
         Dim itemReplySubject As String
 
-        Dim step_Renamed As Integer
+        Dim lastVerbExecuted As Integer
         Dim msgboxStyle As MsgBoxResult
         Dim msg As String
 
@@ -376,21 +368,20 @@ errHandler:
 
                     ' special case for one user
                     If Me.User = "Contoso Legal Group" Then
-                        step_Renamed = 102
+                        lastVerbExecuted = 102
                     Else
-                        ' step_Renamed is reused here to hold the last verb value read from the
-                        ' item. An item without that property (never answered) keeps 0: no
+                        ' An item without the last-verb property (never answered) keeps 0: no
                         ' last verb.
                         On Error Resume Next
-                        step_Renamed =
+                        lastVerbExecuted =
                             temp.PropertyAccessor.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x10810003")
                         On Error GoTo errHandler
-                        WriteToLog("YSOpenInspector", "LastVerbExecuted: " & step_Renamed)
+                        WriteToLog("YSOpenInspector", "LastVerbExecuted: " & lastVerbExecuted)
                     End If
 
                     ' Only unsent items whose last verb is 102 or 103 go on to the recipient
                     ' check; any other value ends the check with no prompt.
-                    If step_Renamed = 102 Or step_Renamed = 103 Then
+                    If lastVerbExecuted = 102 Or lastVerbExecuted = 103 Then
                         If temp.Sent = False Then
                             ' Meeting items pass the type filter above but never reach the
                             ' recipient check.
@@ -634,30 +625,21 @@ errHandler:
                     Implements ElnetoInterfaceEngine.IModuleAPI.YSInspectorClose
 
 
-        Dim functionReturnValue As Integer
-
-
-        Return functionReturnValue
+        Return 0
 
     End Function
 
     Private Function IModuleAPI_YSInspectorActivate(ByVal inspector As Outlook.Inspector) As Integer Implements ElnetoInterfaceEngine.IModuleAPI.YSInspectorActivate
 
 
-        Dim functionReturnValue As Integer
-
-
-        Return functionReturnValue
+        Return 0
 
     End Function
 
     Private Function IModuleAPI_YSInspectorDeactivate(ByVal inspector As Outlook.Inspector) As Integer Implements ElnetoInterfaceEngine.IModuleAPI.YSInspectorDeactivate
 
 
-        Dim functionReturnValue As Integer
-
-
-        Return functionReturnValue
+        Return 0
 
     End Function
 

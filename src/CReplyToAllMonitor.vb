@@ -166,7 +166,7 @@ Partial Public Class CReplyToAllMonitor
     '   Outlook.  But ReplyToAllMonitor will continue to be in memory, since Outlook
     '   did not properly shut down ReplyToAllMonitor as per its own recommendations/specs.
     'By yourself terminating when possible, you avoid the problem above
-    Private Sub Class_Terminate_Renamed()
+    Private Sub Class_Terminate()
         ' Terminating runs the same cleanup as an engine shutdown.
         IModuleAPI_YSShutdown()
     End Sub
