@@ -44,7 +44,6 @@ Partial Public Class CReplyToAllMonitor
         Dim text As String
         Dim displayStyleWanted As String
         Dim flags As MsgBoxStyle
-        Dim secondsAllowed As Integer
         Dim lastLineNumber As Integer = 2
         Const myProcName As String = "CheckForBCCWarning"
         Dim allowedEmails As String
@@ -289,17 +288,16 @@ Partial Public Class CReplyToAllMonitor
                         text = GetSetting(YSUtil_GetAppTitle(), m_section, "DisplayPromptBCCHTMLText", "<span style=""color:Black;font-size:13.00pt;font-family:Calibri;font-weight:bold;text-align:left;"">You were blind copied on this email. Are you sure you want to reply to everyone?</span><br>")
                         WriteToLog(myProcName, "Text: " & text)
                         warningToDisplay.MessageText = text
-                        secondsAllowed = 3
                         ' With BCCAllowUserToDecide on, only No blocks the reply. With it off,
                         ' the prompt offers only OK, and acknowledging it always blocks the
                         ' reply.
                         If CBool(GetSetting(YSUtil_GetAppTitle(), m_section, "BCCAllowUserToDecide", CStr(True))) Then
-                            Response = warningToDisplay.Ask(MsgBoxStyle.YesNo, m_friendlyName, secondsAllowed, Nothing)
+                            Response = warningToDisplay.Ask(MsgBoxStyle.YesNo, m_friendlyName, m_whichFormReplyToAllBCC, Nothing)
                             If Response = MsgBoxResult.No Then
                                 CheckForBCCWarning = True
                             End If
                         Else
-                            Response = warningToDisplay.Ask(MsgBoxStyle.OkOnly, m_friendlyName, secondsAllowed, Nothing)
+                            Response = warningToDisplay.Ask(MsgBoxStyle.OkOnly, m_friendlyName, m_whichFormReplyToAllBCC, Nothing)
                             If Response = MsgBoxResult.Ok Then
                                 CheckForBCCWarning = True
                             End If
@@ -452,7 +450,7 @@ ProcError:
             End If
         Loop
 
-        lastFieldNo = m_addInId
+        lastFieldNo = 42
         myFilter = Nothing
         contentFilter = Nothing
 
@@ -568,7 +566,7 @@ ProcError:
 
                         enterId = mRset.Fields(3).Value & ""
                         lastLineNumber = 16
-                        If (isDL = 1 Or isDL = 5) Then
+                        If (isDL = OlDisplayType.olDistList Or isDL = OlDisplayType.olPrivateDistList) Then
 
                             WriteToLog("SearchForMeInListOfAddressEntries", "Found DL to check")
 
@@ -579,7 +577,7 @@ ProcError:
                             ' Unlike the top level, a nested Exchange DL that is not wanted is
                             ' skipped here rather than treated as containing the user.
                             If GetSetting(YSUtil_GetAppTitle(), m_section, "ExamineExchangeDLsWanted", "True") Then
-                                If isDL = 1 Then
+                                If isDL = OlDisplayType.olDistList Then
                                     wantedDLsFound = True
                                 End If
 
@@ -587,7 +585,7 @@ ProcError:
 
                             If Not wantedDLsFound Then
                                 If GetSetting(YSUtil_GetAppTitle(), m_section, "ExaminePrivateDLsWanted", "True") Then
-                                    If isDL = 5 Then
+                                    If isDL = OlDisplayType.olPrivateDistList Then
                                         wantedDLsFound = True
                                     End If
 

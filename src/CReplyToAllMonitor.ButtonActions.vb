@@ -31,13 +31,13 @@ Partial Public Class CReplyToAllMonitor
 
         lineNumber = 2
 
-        If buttonId = 3 Or buttonId = 4 Then
+        If buttonId = m_explorerReplyButtonId Or buttonId = m_inspectorReplyButtonId Then
             lineNumber = 4
 
             ' Are we checking for multiple recipients?
             eResult = GetSetting(YSUtil_GetAppTitle, m_section, "MultipleRecipients", 0)
             If eResult Then
-                If buttonId = 3 Then
+                If buttonId = m_explorerReplyButtonId Then
                     lineNumber = 6
                     Dim App As Microsoft.Office.Interop.Outlook.Application = m_engine.olApp
                     Dim explorer As Microsoft.Office.Interop.Outlook.Explorer = App.ActiveExplorer()
@@ -82,7 +82,7 @@ Partial Public Class CReplyToAllMonitor
             ' warnings can appear for one click.
             eResult = GetSetting(YSUtil_GetAppTitle, m_section, "RecipientsHasDL", 0)
             If eResult Then
-                If buttonId = 3 Then
+                If buttonId = m_explorerReplyButtonId Then
                     lineNumber = 6
                     Dim App As Microsoft.Office.Interop.Outlook.Application = m_engine.olApp
                     Dim explorer As Microsoft.Office.Interop.Outlook.Explorer = App.ActiveExplorer()
@@ -118,7 +118,7 @@ Partial Public Class CReplyToAllMonitor
                 End If
             End If
 
-        ElseIf buttonId = 1 Or buttonId = 2 Then
+        ElseIf buttonId = m_explorerReplyToAllButtonId Or buttonId = m_inspectorReplyToAllButtonId Then
             ' Reply To or Reply To All button clicked
             lineNumber = 24
 
@@ -146,7 +146,7 @@ Partial Public Class CReplyToAllMonitor
                         WriteToLog("YSButtonAction", "Reply To All occurring from a shared mailbox and is being ignored")
 
                     Else
-                        If buttonId = 1 Then
+                        If buttonId = m_explorerReplyToAllButtonId Then
                             lineNumber = 26
                             Dim selection As Microsoft.Office.Interop.Outlook.Selection = explorer.Selection
 
@@ -196,7 +196,7 @@ Partial Public Class CReplyToAllMonitor
                     ' setting is explicitly 0.
                     eResult = GetSetting(YSUtil_GetAppTitle, m_section, "Enabled", "1")
                     If eResult Then
-                        If buttonId = 1 Then
+                        If buttonId = m_explorerReplyToAllButtonId Then
                             lineNumber = 25
                             Dim App As Microsoft.Office.Interop.Outlook.Application = m_engine.olApp
                             Dim explorer As Microsoft.Office.Interop.Outlook.Explorer = App.ActiveExplorer()

@@ -73,9 +73,9 @@ Partial Public Class CReplyToAllMonitor
                 WriteToLog("IsRecipientADL", "Recip #" & recipIndex & " Name: " & name)
                 WriteToLog("IsRecipientADL", name & " is a DL: " & DLDisplayType)
 
-                ' Only recipients whose display type is 1 are tested against the name lists; with
-                ' no list given, the first such recipient returns True.
-                If currentAddress.DisplayType = 1 Then
+                ' Only distribution lists are tested against the name lists; with no list given,
+                ' the first such recipient returns True.
+                If currentAddress.DisplayType = rdoDisplayTypes.olDistList Then
                     ' A wanted-name list takes precedence: when both lists are given,
                     ' ExcludedDLNames is not consulted.
                     If DLNameWanted <> "" Then
@@ -179,7 +179,7 @@ ErrorHandler:
                 WriteToLog("IsRecipientADL", "Recip #" & recipIndex & " Name: " & name)
                 WriteToLog("IsRecipientADL", name & " is a DL: " & DLDisplayType)
 
-                If currentAddress.DisplayType = 1 Then
+                If currentAddress.DisplayType = rdoDisplayTypes.olDistList Then
                     If DLNameWanted <> "" Then
                         phraseList = New CKeywords
                         phraseList.KeywordListDelimiter = ";"
@@ -233,8 +233,8 @@ ErrorHandler:
     End Function
 
     ''' <summary>
-    ''' True as soon as any recipient has display type 1, with no name filtering and no type check
-    ''' on the item.
+    ''' True as soon as any recipient is a distribution list, with no name filtering and no type
+    ''' check on the item.
     ''' </summary>
     Private Function IsRecipientHasDL(ByVal RDOmail As RDOMail) As Boolean
         On Error GoTo ErrorHandler
@@ -272,7 +272,7 @@ ErrorHandler:
             WriteToLog("IsRecipientHasDL", "Recip #" & recipIndex & " Name: " & name)
             WriteToLog("IsRecipientHasDL", "Recip #" & recipIndex & " DisplayType: " & DLDisplayType.ToString)
 
-            If currentAddress.DisplayType = 1 Then
+            If currentAddress.DisplayType = rdoDisplayTypes.olDistList Then
                 IsRecipientHasDL = True
                 Exit For
             End If
@@ -398,7 +398,7 @@ ErrorHandler:
                 WriteToLog("RemoveMyself", "ReplyRecipients.Count (after): " & oRecipients.Count)
                 WriteToLog("RemoveMyself", "ReplyItem.ReplyRecipients.Count (after): " & oReplyItem.ReplyRecipients.Count)
 
-                lineNumber = m_addInId
+                lineNumber = 42
                 withSubject = oReplyItem.Subject
                 lineNumber = 43
                 ' In this path the result comes from DisplayEmail, so a failure there returns

@@ -72,7 +72,7 @@ Partial Public Class CReplyToAllMonitor
             currentStep = 40
 
             olFolder = explorer.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderOutbox)
-            currentStep = m_addInId
+            currentStep = 42
             m_outboxFolderEntryId = olFolder.EntryID
             olFolder = Nothing
             currentStep = 60
@@ -523,7 +523,7 @@ errHandler:
                 searchName = myKeywords.PhraseItem(i)
                 result = YSUtil_Compare(currentSubject, searchName)
                 ' Any nonzero result from YSUtil_Compare counts as a match and stops the loop.
-                If result <> 0 Then
+                If result <> CompareResult.NotFound Then
                     ' is matched
                     WriteToLog("AllowedSubject", "Subject is on the disallowed list: " & currentSubject)
                     Return False

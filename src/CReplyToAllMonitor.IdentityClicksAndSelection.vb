@@ -346,9 +346,9 @@ ErrorHandler:
                         ProcessClick = False
                     Case Is = "Reply"
                         If calledFrom = "Inspector" Then
-                            source = 4
+                            source = m_inspectorReplyButtonId
                         Else
-                            source = 3
+                            source = m_explorerReplyButtonId
                         End If
                         ' The inspector is captured before the action runs. This way the window
                         ' closed afterwards is the one the click came from, even if the action
@@ -367,10 +367,10 @@ ErrorHandler:
                         ' also note that the Click To Call problem can be worked around by closing Outlook and restarting.  This is why when no instances of Outlook are running but there is a click to
                         ' call item in the queue, we start Outlook to process it.  As usual in such situations Outlook must run to process the item.
                         If m_ciscoClickToCallAddInIsInstalled Then
-                            ' With the Cisco add-in present, an Explorer Reply (source 3) never
-                            ' runs the module action. skipClick is turned off and the result stays
-                            ' False, so Outlook's own reply goes ahead.
-                            If source = 3 Then
+                            ' With the Cisco add-in present, an Explorer Reply never runs the
+                            ' module action. skipClick is turned off and the result stays False,
+                            ' so Outlook's own reply goes ahead.
+                            If source = m_explorerReplyButtonId Then
                                 ProcessClick = False
                                 skipClick = False
                                 WriteToLog("ProcessClick", "Explorer click with Cisco.ClickTocall detected...skipping ProcessClick")
@@ -378,10 +378,8 @@ ErrorHandler:
                         End If
 
                         If skipClick Then
-                            ' Source codes: 1 is ReplyToAll from an Explorer, 2 is ReplyToAll from
-                            ' an Inspector, 3 is Reply from an Explorer and 4 is Reply from an
-                            ' Inspector. ProcessClick is passed ByRef, so the action can set the
-                            ' value this function returns.
+                            ' ProcessClick is passed ByRef, so the action can set the value this
+                            ' function returns.
                             Call IModuleAPI_YSButtonAction(source, ProcessClick)
                         End If
                         If calledFrom = "Inspector" Then
@@ -398,9 +396,9 @@ ErrorHandler:
                         End If
                     Case Is = "ReplyToAll"
                         If calledFrom = "Inspector" Then
-                            source = 2
+                            source = m_inspectorReplyToAllButtonId
                         Else
-                            source = 1
+                            source = m_explorerReplyToAllButtonId
                         End If
                         If calledFrom = "Inspector" Then myInspector = myOlApp.ActiveInspector
                         Call IModuleAPI_YSButtonAction(source, ProcessClick)

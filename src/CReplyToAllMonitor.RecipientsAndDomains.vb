@@ -492,10 +492,10 @@ ProcError:
         For KeywordIndex = 0 To myKeywords.PhraseCount - 1
             kwdPhrase = myKeywords.PhraseItem(KeywordIndex)
             WriteToLog("CheckForMatchingDomains", "Comparing with '" & kwdPhrase & "'")
-            ' Only a result of 1 counts as a match. With an empty domain list nothing matches, so
+            ' Only Found counts as a match. With an empty domain list nothing matches, so
             ' every address is reported as external.
             Compare = YSUtil_Compare(mailDomain, kwdPhrase)
-            If Compare = 1 Then
+            If Compare = CompareResult.Found Then
                 ' A match was found
                 Complied = True
                 Exit For

@@ -19,9 +19,9 @@ Partial Public Class CReplyToAllMonitor
     Implements ElnetoInterfaceEngine.IModuleAPI
 
     ''' <summary>
-    ''' Walks the members of the address entry with the given ID. Entries whose list type is 1 or 5
-    ''' are searched recursively, and every other member is compared with IsMyName. The search stops
-    ''' at the first match.
+    ''' Walks the members of the address entry with the given ID. Distribution lists are searched
+    ''' recursively, and every other member is compared with IsMyName. The search stops at the first
+    ''' match.
     ''' </summary>
     Private Function SearchForMeInListOfAddressEntries(myRDOSession As Redemption.RDOSession,
                                                        ByVal myEntryId As String,
@@ -95,7 +95,7 @@ Partial Public Class CReplyToAllMonitor
                     '                                 - Recipient: olList = 0 
                     '                                 - olList = 5 = Contact (a pain in the neck as the next address entry to check is often an Exchange legacydn address belonging to the contact)
                     '                                 - olList = 1 = dl (good without any pains)
-                    If recipAddressListType = 1 Or recipAddressListType = 5 Then
+                    If recipAddressListType = Outlook.OlDisplayType.olDistList Or recipAddressListType = Outlook.OlDisplayType.olPrivateDistList Then
                         WriteToLog("SearchForMeInListOfAddressEntries", "Found DL to check")
 
                         ' Recurses with the member's own entry ID. A hit anywhere below also ends
@@ -389,7 +389,6 @@ ErrorHandler:
 
                 ' Any DisplayStyleWanted value other than "HTML" uses the plain message box.
                 If displayStyle = "HTML" Then
-                    Dim displayMessage As Integer
                     Dim htmlWarningPrompt As New frmHTMLWarningPrompt
                     Dim displayTitleText As String
                     Dim displayText As String
@@ -412,8 +411,7 @@ ErrorHandler:
                     WriteToLog("CheckForBCCWarning", "Text: " & displayText)
                     htmlWarningPrompt.MessageText = displayText
 
-                    displayMessage = 1
-                    Dim answer As VB.MsgBoxResult = htmlWarningPrompt.Ask(MsgBoxStyle.YesNo, m_friendlyName, displayMessage, Nothing)
+                    Dim answer As VB.MsgBoxResult = htmlWarningPrompt.Ask(MsgBoxStyle.YesNo, m_friendlyName, m_whichFormReplyToAllMonitor, Nothing)
                     If answer = MsgBoxResult.No Then CheckForMultipleRecipients = True
                 Else
                     ' For example, with the default threshold of 1, three recipients trigger the
@@ -498,7 +496,6 @@ ErrorHandler:
                 Dim displayStyle = GetSetting(YSUtil_GetAppTitle(), m_section, "DisplayStyleWanted", "Standard")
 
                 If displayStyle = "HTML" Then
-                    Dim displayMessage As Integer
                     Dim htmlWarningPrompt As New frmHTMLWarningPrompt
                     Dim displayTitleText As String
                     Dim displayText As String
@@ -519,8 +516,7 @@ ErrorHandler:
                     WriteToLog("CheckForRecipientsHasDL", "Text: " & displayText)
                     htmlWarningPrompt.MessageText = displayText
 
-                    displayMessage = 1
-                    answer = htmlWarningPrompt.Ask(MsgBoxStyle.YesNo, m_friendlyName, displayMessage, Nothing)
+                    answer = htmlWarningPrompt.Ask(MsgBoxStyle.YesNo, m_friendlyName, m_whichFormReplyToAllMonitor, Nothing)
                 Else
                     message = GetSetting(YSUtil_GetAppTitle(), m_section, "RecipientsHasDLPrompt", "It appears that there is a distribution list " &
                                         "on this message. Are you sure you want to reply to " &
@@ -558,8 +554,8 @@ ErrorHandler:
         ' disabled.
         CancelDefault = False
 
-        ' buttonId 1 means the explorer button; any other value is treated as the inspector.
-        If buttonId = 1 Then
+        ' Any button other than the explorer's is treated as the inspector's.
+        If buttonId = m_explorerReplyToAllButtonId Then
             ' From Explorer
             WriteToLog(NAME, "Reply To All button clicked from explorer: " & m_replyToAll.Count)
         Else
@@ -580,7 +576,7 @@ ErrorHandler:
 
             m_checkSelfRemoval = True
 
-            If buttonId = 1 Then
+            If buttonId = m_explorerReplyToAllButtonId Then
 
                 Dim olApp As Outlook.Application = m_engine.olApp
 

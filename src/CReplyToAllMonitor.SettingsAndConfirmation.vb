@@ -332,10 +332,9 @@ Partial Public Class CReplyToAllMonitor
 
             End If
 
-            ' Reason codes used below: 1 is the general prompt, 2 is outside domains, 4 is a
-            ' distribution list, and 5 is matched addresses. The reason picks the message text and
-            ' is passed to the HTML prompt.
-            reason = 1
+            ' The reason, one of the HTML prompt's forms, picks the message text and is passed to
+            ' the HTML prompt.
+            reason = m_whichFormReplyToAllMonitor
 
             WriteToLog("CheckForReplyToAllConfirmation", "PromptWanted: " & bPromptWanted.ToString)
 
@@ -353,10 +352,10 @@ Partial Public Class CReplyToAllMonitor
                             bADL = IsRecipientADL(RDOMail, "", "", False)
                         End If
                         If bADL = True Then
-                            reason = 4
+                            reason = m_whichFormReplyToAllDL
                             bPromptWanted = True
                         Else
-                            reason = 2
+                            reason = m_whichFormReplyToAllOD
                             bPromptWanted = CheckForOutsideDomains(RDOMail)
                         End If
                     ElseIf User = "Westvale Solicitors" Then
@@ -385,7 +384,7 @@ Partial Public Class CReplyToAllMonitor
                                 ' that matches two entries is listed twice in the message.
                                 Dim intReplacedWithNext As Integer = YSUtil_Compare(value, ODNSplit(index))
                                 If intReplacedWithNext = CompareResult.Found Then
-                                    reason = 5
+                                    reason = m_whichFormReplyToAllDoesNotAcceptEmail
                                     If originalString.Length = 0 Then
                                         originalString = value
                                     Else
@@ -402,7 +401,7 @@ Partial Public Class CReplyToAllMonitor
                     Else
 
                         bPromptWanted = CheckForOutsideDomains(RDOMail)
-                        reason = 2
+                        reason = m_whichFormReplyToAllOD
 
                     End If
 
@@ -416,7 +415,7 @@ Partial Public Class CReplyToAllMonitor
             DisplayWanted = GetSetting(YSUtil_GetAppTitle, m_section, "DisplayStyleWanted", "Standard")
             confirmMsg = GetSetting(YSUtil_GetAppTitle, m_section, "Message", "Are you sure you want to reply to all?")
 
-            If reason = 2 Then
+            If reason = m_whichFormReplyToAllOD Then
                 If DisplayWanted = "HTML" Then
                     ' With HTML display and outside domains, a set outside-domain message replaces
                     ' the general one. It is then placed into the %ConfirmationMessage% template
@@ -427,13 +426,13 @@ Partial Public Class CReplyToAllMonitor
 
             If User = "Northgate Advocates" Then
                 If bADL = True Then
-                    reason = 4
+                    reason = m_whichFormReplyToAllDL
                     confirmMsg = GetSetting(YSUtil_GetAppTitle, m_section, "MessageDL", "The recipient list includes one or more Firm Distribution Lists which may include a large number of addresses. Are you sure you want to Reply to All?")
                 End If
             End If
 
             If User = "Westvale Solicitors" Then
-                reason = 5
+                reason = m_whichFormReplyToAllDoesNotAcceptEmail
                 confirmMsg = GetSetting(YSUtil_GetAppTitle, m_section, "MessageOD", "<span style=""color:Black;font-size:13.00pt;font-family:Calibri;font-weight:bold;text-align:left;"">%ConfirmationMessage%</span><br>")
                 confirmMsg = confirmMsg.Replace("%EmailAddress%", originalString)
                 SaveSetting(YSUtil_GetAppTitle, m_section, "MessageOD", confirmMsg)
@@ -454,7 +453,7 @@ Partial Public Class CReplyToAllMonitor
             ' when HTML is selected.
             If DisplayWanted = "HTML" Then
                 Dim htmlPrompt As New frmHTMLWarningPrompt
-                If reason = 2 Then
+                If reason = m_whichFormReplyToAllOD Then
                     Dim emailTitle As String = GetSetting(YSUtil_GetAppTitle, m_section, "DisplayPromptOutsideDomainsTitle", "<p style=""color:RGB(194,0,0);font-size:13.00pt;font-family:Calibri;font-weight:bold; text-align:left;"">Reply To All?</span><br><br>")
                     WriteToLog("CheckForReplyToAllConfirmation", "Title: " & emailTitle)
                     htmlPrompt.DisplayTitleText = emailTitle
