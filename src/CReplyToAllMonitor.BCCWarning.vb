@@ -28,15 +28,15 @@ Partial Public Class CReplyToAllMonitor
         Dim rdoColRecipients As RDORecipients
         Dim SafeItemTable As MAPITable
         Dim MyRecord As Object 'Recordset
-        Dim RecipAddress As Object
+        Dim displayType As Object
         Dim MyMsg As String
         Dim Response As MsgBoxResult
         Dim [nameSpace] As Microsoft.Office.Interop.Outlook.NameSpace = Nothing
         Dim fFoundMe As Boolean
         Dim IsDL As Boolean
-        Dim DLMember As String
+        Dim dlEntryId As String
         Dim recipField As String
-        Dim recipName As String
+        Dim searchText As String
         Dim checkIndex As Integer
         Dim wantedDLsFound As Boolean
         Dim warningToDisplay As frmHTMLWarningPrompt
@@ -80,19 +80,19 @@ Partial Public Class CReplyToAllMonitor
                 ' matches the user never counts as blind copied.
                 recipField = rdoMailItem.To & "; " & rdoMailItem.CC & "; " & rdoMailItem.SenderName & "; " & senderAddress
 
-                recipName = ReceivedByEmailAddress
-                checkIndex = InStr(recipField, recipName, CompareMethod.Text)
+                searchText = ReceivedByEmailAddress
+                checkIndex = InStr(recipField, searchText, CompareMethod.Text)
                 ' InStr finds an empty string at 1, so a message without the address goes on to the
                 ' name.
-                If checkIndex AndAlso recipName <> "" Then
-                    WriteToLog(myProcName, "Found Address '" & recipName & "' in [" & recipField & "]")
+                If checkIndex AndAlso searchText <> "" Then
+                    WriteToLog(myProcName, "Found Address '" & searchText & "' in [" & recipField & "]")
                     Return False
                 End If
 
-                recipName = ReceivedByEmailName
-                checkIndex = InStr(recipField, recipName, CompareMethod.Text)
+                searchText = ReceivedByEmailName
+                checkIndex = InStr(recipField, searchText, CompareMethod.Text)
                 If checkIndex Then
-                    WriteToLog(myProcName, "Found Name '" & recipName & "' in [" & recipField & "]")
+                    WriteToLog(myProcName, "Found Name '" & searchText & "' in [" & recipField & "]")
                     Return False
                 End If
 
@@ -157,13 +157,13 @@ Partial Public Class CReplyToAllMonitor
                 ' continues to the next row must also call MoveNext.
                 For lngIndex = 1 To recipCnt
 
-                    RecipAddress = MyRecord.Fields(2).Value
+                    displayType = MyRecord.Fields(2).Value
 
                     IsDL = False
 
-                    WriteToLog(myProcName, "IsDL: " & RecipAddress.ToString)
-                    If IsNumeric(RecipAddress) Then
-                        If RecipAddress = OlDisplayType.olDistList Or RecipAddress = OlDisplayType.olPrivateDistList Then
+                    WriteToLog(myProcName, "IsDL: " & displayType.ToString)
+                    If IsNumeric(displayType) Then
+                        If displayType = OlDisplayType.olDistList Or displayType = OlDisplayType.olPrivateDistList Then
                             WriteToLog(myProcName, "Found DL to check")
                             wantedDLsFound = False
 
@@ -172,11 +172,11 @@ Partial Public Class CReplyToAllMonitor
                             ' warning is shown. A private DL that is not wanted is instead
                             ' handled like an ordinary recipient row.
                             If GetSetting(YSUtil_GetAppTitle(), m_section, "ExamineExchangeDLsWanted", "True") Then
-                                If RecipAddress = OlDisplayType.olDistList Then
+                                If displayType = OlDisplayType.olDistList Then
                                     wantedDLsFound = True
                                 End If
                             Else
-                                If RecipAddress = OlDisplayType.olDistList Then
+                                If displayType = OlDisplayType.olDistList Then
                                     fFoundMe = True
                                     Exit For
                                 End If
@@ -184,7 +184,7 @@ Partial Public Class CReplyToAllMonitor
 
                             If Not wantedDLsFound Then
                                 If GetSetting(YSUtil_GetAppTitle(), m_section, "ExaminePrivateDLsWanted", "True") Then
-                                    If RecipAddress = OlDisplayType.olPrivateDistList Then
+                                    If displayType = OlDisplayType.olPrivateDistList Then
                                         wantedDLsFound = True
                                     End If
                                 End If
@@ -213,10 +213,10 @@ Partial Public Class CReplyToAllMonitor
                             fFoundMe = True
                         Else
 
-                            DLMember = MyRecord.Fields(3).Value & ""
+                            dlEntryId = MyRecord.Fields(3).Value & ""
                             ' The DL is expanded by its entry ID; the first DL found to
                             ' contain the user ends the loop.
-                            fFoundMe = SearchForMeQuicklyInListOfAddressEntries(m_myRDOSession, DLMember, ReceivedByEmailName, ReceivedByEmailAddress)
+                            fFoundMe = SearchForMeQuicklyInListOfAddressEntries(m_myRDOSession, dlEntryId, ReceivedByEmailName, ReceivedByEmailAddress)
                         End If
 
                         If fFoundMe Then
@@ -405,7 +405,7 @@ ProcError:
         On Error GoTo ProcError
         Dim myColumns(0) As Integer
         Dim PR_DISPLAY_NAME As Integer = &H3001001E
-        Dim lastFieldNo As Integer = 2
+        Dim lastLineNumber As Integer = 2
         Dim nextRow As Object
         Dim contactFound As Boolean = False
 
@@ -414,30 +414,30 @@ ProcError:
         nextRow = Nothing
         startAt = 1
 
-        lastFieldNo = 10
+        lastLineNumber = 10
         Dim myFilter As TableFilter = theTable.Filter
         myFilter.Clear()
 
-        lastFieldNo = 12
+        lastLineNumber = 12
         Dim contentFilter As Redemption.RestrictionContent = myFilter.SetKind(Redemption.RestrictionKind.RES_CONTENT)
-        lastFieldNo = 14
+        lastLineNumber = 14
         contentFilter.ulFuzzyLevel = ContentFuzzyLevel.FL_IGNORECASE
         contentFilter.ulPropTag = PR_DISPLAY_NAME
         contentFilter.lpProp = fullName
 
-        lastFieldNo = 24
+        lastLineNumber = 24
         ' Limits the table to one column, so nextRow(0) is the display name.
         myColumns(0) = PR_DISPLAY_NAME
-        lastFieldNo = 26
+        lastLineNumber = 26
         theTable.Columns = myColumns
 
-        lastFieldNo = 28
+        lastLineNumber = 28
         Dim fFound As Boolean = myFilter.FindFirst(True)
         Do While fFound
-            lastFieldNo = 30
+            lastLineNumber = 30
             nextRow = theTable.GetRow()
 
-            lastFieldNo = 32
+            lastLineNumber = 32
             ' A row whose display name property is missing comes back as an Error value and is
             ' skipped.
             If TypeName(nextRow(0)) <> "Error" Then
@@ -450,7 +450,7 @@ ProcError:
             End If
         Loop
 
-        lastFieldNo = 42
+        lastLineNumber = 42
         myFilter = Nothing
         contentFilter = Nothing
 
@@ -461,7 +461,7 @@ ProcError:
 
 ProcError:
         Dim errText As String
-        errText = "Error occurred.  LastLineNumber: " & CStr(lastFieldNo) & "; Reason: " & Err.Description
+        errText = "Error occurred.  LastLineNumber: " & CStr(lastLineNumber) & "; Reason: " & Err.Description
         YSUtil_MsgBox(errText, 0, "ReplyToAllMonitor.FindInDLByFullName")
 
         Return True
@@ -487,7 +487,7 @@ ProcError:
         Dim aliasName As String
         Dim smtpAddress As String
         Dim isDL As Integer
-        Dim enterId As String
+        Dim entryId As String
         Dim lastLineNumber As Integer
 
         Dim searchKeywords As CKeywords
@@ -564,7 +564,7 @@ ProcError:
 
                         isDL = mRset.Fields(2).Value
 
-                        enterId = mRset.Fields(3).Value & ""
+                        entryId = mRset.Fields(3).Value & ""
                         lastLineNumber = 16
                         If (isDL = OlDisplayType.olDistList Or isDL = OlDisplayType.olPrivateDistList) Then
 
@@ -599,7 +599,7 @@ ProcError:
                             Else
 
                                 ' The first nested DL that contains the user ends the loop.
-                                fFoundMe = SearchForMeInListOfAddressEntries(myRDOSession, enterId, ReceivedByEmailName, ReceivedByEmailAddress)
+                                fFoundMe = SearchForMeInListOfAddressEntries(myRDOSession, entryId, ReceivedByEmailName, ReceivedByEmailAddress)
 
                                 If fFoundMe Then
                                     Exit For

@@ -292,15 +292,15 @@ ErrHandler:
         Dim sMatchCriteria As String = "*mediagroup.example"
         ' Once any account matches, this stays True for the rest of the loop, so every later log
         ' line also reports True.
-        Dim sMACounter As Boolean
+        Dim matchFound As Boolean
 
         On Error GoTo ErrHandler
 
         Dim lineNumber As Integer = 20
-        Dim Outlook As Microsoft.Office.Interop.Outlook.Application = m_engine.olApp
+        Dim olApp As Microsoft.Office.Interop.Outlook.Application = m_engine.olApp
         lineNumber = 22
 
-        Dim olNS As Microsoft.Office.Interop.Outlook.NameSpace = Outlook.GetNamespace("MAPI")
+        Dim olNS As Microsoft.Office.Interop.Outlook.NameSpace = olApp.GetNamespace("MAPI")
 
         lineNumber = 24
 
@@ -333,7 +333,7 @@ ErrHandler:
                         WriteToLog("GetAllAddresses", "Email address: " & oRDOAccount.CurrentUser.SMTPAddress & " for " & oRDOAccount.Name & "; Account type = " & oRDOAccount.AccountTypeStr)
                         ' A result above zero counts as a match.
                         If YSUtil_Compare(oRDOAddressEntry.SMTPAddress, sMatchCriteria) > 0 Then
-                            sMACounter = True
+                            matchFound = True
                         End If
                     Else
                         'Nothing to do, address exists but it's empty
@@ -348,7 +348,7 @@ ErrHandler:
 
             lineNumber = 48
             ' Logged once per account with the running value, not only at the end.
-            WriteToLog("GetAllAddresses", "Match found: " & sMACounter)
+            WriteToLog("GetAllAddresses", "Match found: " & matchFound)
         Next
 
         'Now check for any other SMTP addresses

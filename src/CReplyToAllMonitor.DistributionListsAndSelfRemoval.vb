@@ -303,7 +303,7 @@ ErrorHandler:
         Dim lineNumber As Integer
         Dim oReplyItem As Object
         Dim oRecipients As Object
-        Dim i As Object
+        Dim oRecipient As Object
         Dim temp As Object
         Dim index As Integer
         Dim sSavePath As String
@@ -345,17 +345,17 @@ ErrorHandler:
             For index = oRecipients.Count To 1 Step -1
 
                 lineNumber = 12
-                i = oRecipients.item(index)
+                oRecipient = oRecipients.item(index)
 
                 lineNumber = 14
-                If (IsMe(i)) Then
+                If (IsMe(oRecipient)) Then
                     lineNumber = 16
-                    WriteToLog("RemoveMyself", "Found myself: " & i.Name)
+                    WriteToLog("RemoveMyself", "Found myself: " & oRecipient.Name)
                     lineNumber = 18
                     oRecipients.Remove(index)
                     lineNumber = 20
                 End If
-                i = Nothing
+                oRecipient = Nothing
 
             Next
 
@@ -371,17 +371,17 @@ ErrorHandler:
             For index = oRecipients.Count To 1 Step -1
 
                 lineNumber = 28
-                i = oRecipients.item(index)
+                oRecipient = oRecipients.item(index)
 
                 lineNumber = 30
-                If (IsMe(i)) Then
+                If (IsMe(oRecipient)) Then
                     lineNumber = 32
-                    WriteToLog("RemoveMyself", "Found myself: " & i.Name)
+                    WriteToLog("RemoveMyself", "Found myself: " & oRecipient.Name)
                     lineNumber = 34
                     oRecipients.Remove(index)
                     lineNumber = 36
                 End If
-                i = Nothing
+                oRecipient = Nothing
 
             Next
 
@@ -418,7 +418,7 @@ ErrorHandler:
                 RemoveMyself = True
             End If
 
-            i = Nothing
+            oRecipient = Nothing
             oRecipients = Nothing
             oReplyItem = Nothing
             temp = CreateObject("SSOutlook.SSMAPIUtils")
@@ -436,7 +436,7 @@ ErrorHandler:
 
         ' References are released here too, but m_checkSelfRemoval and any saved file are left as
         ' they are.
-        i = Nothing
+        oRecipient = Nothing
         oRecipients = Nothing
         oReplyItem = Nothing
 

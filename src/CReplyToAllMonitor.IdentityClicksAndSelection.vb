@@ -307,7 +307,7 @@ ErrorHandler:
         Dim myInspector As Outlook.Inspector = Nothing
         Dim myOlExplorer As Outlook.Explorer
         Dim myOlFolder As Outlook.MAPIFolder
-        Dim skipClick As Boolean
+        Dim handleClick As Boolean
         Dim olInstVersion As String
         Dim source As Integer
 
@@ -327,17 +327,17 @@ ErrorHandler:
             ' We're going via the timer method to get an accurate reading (in 2007 fetching the current selection works so long as you call it
             ' immediately) as the click handler exists too long and subject line changes can occur after the timer starts
 
-            skipClick = False
-            ' skipClick means the opposite of its name. It is True only when no click is waiting
-            ' out the delay, and in that case the action runs. While m_ProcessClickWaitTimer is
-            ' True, the Select Case below is bypassed and the click does nothing.
+            handleClick = False
+            ' handleClick is True only when no click is waiting out the delay, and in that case the
+            ' action runs. While m_ProcessClickWaitTimer is True, the Select Case below is bypassed
+            ' and the click does nothing.
             If m_ProcessClickWaitTimer Then
-                skipClick = False
+                handleClick = False
             Else
-                skipClick = True
+                handleClick = True
             End If
 
-            If skipClick Then
+            If handleClick Then
                 Select Case theAction
                     ' Forward returns False. Outlook's own forward is not cancelled, but the delay
                     ' window below still starts.
@@ -354,7 +354,7 @@ ErrorHandler:
                         ' closed afterwards is the one the click came from, even if the action
                         ' makes another window active.
                         If calledFrom = "Inspector" Then myInspector = myOlApp.ActiveInspector
-                        skipClick = True
+                        handleClick = True
                         ' hook for cisco ClickToCall problem whose ID through Outlook is 'Cisco.ClickToCall', this addin jams up Find/ Replace, Save AS, and Print
                         ' when the Click To Call button is invoked in explorer scenario.  It should be pointed out that it only is a symptom when we try to invoke it in explorer mode
                         ' (that is, create a mail item from scratch).  Formerly, we worked around this problem by having Outlook create the inspector, then hacking out the variant from ActiveInspector.currentItem
@@ -368,16 +368,16 @@ ErrorHandler:
                         ' call item in the queue, we start Outlook to process it.  As usual in such situations Outlook must run to process the item.
                         If m_ciscoClickToCallAddInIsInstalled Then
                             ' With the Cisco add-in present, an Explorer Reply never runs the
-                            ' module action. skipClick is turned off and the result stays False,
+                            ' module action. handleClick is turned off and the result stays False,
                             ' so Outlook's own reply goes ahead.
                             If source = m_explorerReplyButtonId Then
                                 ProcessClick = False
-                                skipClick = False
+                                handleClick = False
                                 WriteToLog("ProcessClick", "Explorer click with Cisco.ClickTocall detected...skipping ProcessClick")
                             End If
                         End If
 
-                        If skipClick Then
+                        If handleClick Then
                             ' ProcessClick is passed ByRef, so the action can set the value this
                             ' function returns.
                             Call IModuleAPI_YSButtonAction(source, ProcessClick)

@@ -48,7 +48,7 @@ Partial Public Class CReplyToAllMonitor
         ' becomes its own keyword.
         keywordsToLookFor.KeywordList = ReceivedByEmailName & "; " & ReceivedByEmailAddress
 
-        Dim [me] As Boolean = False
+        Dim foundMe As Boolean = False
 
         currentLine = 4
 
@@ -57,10 +57,10 @@ Partial Public Class CReplyToAllMonitor
 
             currentLine = 6
 
-            Dim [alias] As String = rdoAddressEntry.Name
+            Dim aliasName As String = rdoAddressEntry.Name
             myRDOAddressEntries = rdoAddressEntry.Members
 
-            WriteToLog("SearchforMeInListOfAddressEntries", "Working on " & [alias] & " with " & CStr(myRDOAddressEntries.Count) & " members")
+            WriteToLog("SearchforMeInListOfAddressEntries", "Working on " & aliasName & " with " & CStr(myRDOAddressEntries.Count) & " members")
 
             If myRDOAddressEntries IsNot Nothing Then
 
@@ -100,16 +100,16 @@ Partial Public Class CReplyToAllMonitor
 
                         ' Recurses with the member's own entry ID. A hit anywhere below also ends
                         ' the search at this level.
-                        [me] = SearchForMeInListOfAddressEntries(myRDOSession, recipEntryId, ReceivedByEmailName, ReceivedByEmailAddress)
-                        If [me] Then
+                        foundMe = SearchForMeInListOfAddressEntries(myRDOSession, recipEntryId, ReceivedByEmailName, ReceivedByEmailAddress)
+                        If foundMe Then
                             Exit For
                         End If
                     Else
                         WriteToLog("SearchForMeInListOfAddressEntries", "Checking RecipFullName: " & recipFullName & "; Checking RecipAddress: " & recipAddress)
                         If IsMyName(recipAddress, recipFullName) Then
-                            WriteToLog("SearchForMeInListOfAddressEntries", "Found my name in " & [alias])
+                            WriteToLog("SearchForMeInListOfAddressEntries", "Found my name in " & aliasName)
 
-                            [me] = True
+                            foundMe = True
                             Exit For
                         End If
                     End If
@@ -128,7 +128,7 @@ Partial Public Class CReplyToAllMonitor
             WriteToLog("SearchForMeInListOfAddressEntries", "Warning: Did not find AddressEntry for Entry Id: " & myEntryId)
         End If
 
-        SearchForMeInListOfAddressEntries = [me]
+        SearchForMeInListOfAddressEntries = foundMe
         myRDOAddressEntries = Nothing
         recipientRecord = Nothing
         ado = Nothing

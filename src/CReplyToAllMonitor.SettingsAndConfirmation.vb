@@ -27,7 +27,7 @@ Partial Public Class CReplyToAllMonitor
         Dim setting As String = Registry.GetString("Initialize", 0)
 
         Dim wantedString As String
-        Dim wantedString2 As String
+        Dim wantedMessage As String
         Dim wantedSetting As String
 
         If setting <> "0" Then
@@ -38,8 +38,8 @@ Partial Public Class CReplyToAllMonitor
             wantedString = Registry.GetString("Enabled", 1)
             SaveSetting(YSUtil_GetAppTitle, m_section, "Enabled", wantedString)
 
-            wantedString2 = Registry.GetString("Message", "Are you sure you want to reply to everyone?")
-            SaveSetting(YSUtil_GetAppTitle, m_section, "Message", wantedString2)
+            wantedMessage = Registry.GetString("Message", "Are you sure you want to reply to everyone?")
+            SaveSetting(YSUtil_GetAppTitle, m_section, "Message", wantedMessage)
 
             wantedString = Registry.GetString("OutsideDomainsWanted", 0)
             SaveSetting(YSUtil_GetAppTitle, m_section, "OutsideDomainsWanted", wantedString)
@@ -53,14 +53,14 @@ Partial Public Class CReplyToAllMonitor
             wantedString = Registry.GetString("BCCWarning", 0)
             SaveSetting(YSUtil_GetAppTitle, m_section, "BCCWarning", wantedString)
 
-            wantedString2 = Registry.GetString("BCCWarningPrompt", "You were BCC'd on this message.  Are you sure you want to reply to all recipients?")
-            SaveSetting(YSUtil_GetAppTitle, m_section, "BCCWarningPrompt", wantedString2)
+            wantedMessage = Registry.GetString("BCCWarningPrompt", "You were BCC'd on this message.  Are you sure you want to reply to all recipients?")
+            SaveSetting(YSUtil_GetAppTitle, m_section, "BCCWarningPrompt", wantedMessage)
 
             wantedString = Registry.GetString("MultipleRecipients", 0)
             SaveSetting(YSUtil_GetAppTitle, m_section, "MultipleRecipients", wantedString)
 
-            wantedString2 = Registry.GetString("MultipleRecipientsPrompt", "It appears that there are multiple recipients on this message.  Are you sure you want to reply to just the sender?")
-            SaveSetting(YSUtil_GetAppTitle, m_section, "MultipleRecipientsPrompt", wantedString2)
+            wantedMessage = Registry.GetString("MultipleRecipientsPrompt", "It appears that there are multiple recipients on this message.  Are you sure you want to reply to just the sender?")
+            SaveSetting(YSUtil_GetAppTitle, m_section, "MultipleRecipientsPrompt", wantedMessage)
         End If
 
         Registry.CloseKey()
@@ -180,9 +180,9 @@ Partial Public Class CReplyToAllMonitor
         Dim outsideDomainsWanted As Integer, DisplayWanted As String, confirmMsg As String, returnValue As Microsoft.VisualBasic.MsgBoxResult
         Dim bADL As Boolean
         Dim reason As Integer = 0
-        Dim dispIntOutLook As Outlook.Application
-        Dim dispESExplorer As Redemption.SafeExplorer
-        Dim dispOutlookInspector As Redemption.SafeInspector
+        Dim olApp As Outlook.Application
+        Dim safeExplorer As Redemption.SafeExplorer
+        Dim safeInspector As Redemption.SafeInspector
         Dim parentWIn As System.Windows.Forms.IWin32Window = Nothing
         Dim bPromptWanted As Boolean
 
@@ -382,8 +382,8 @@ Partial Public Class CReplyToAllMonitor
                                 value = values.Item(counter)
                                 ' Every recipient is compared with every entry, so a recipient
                                 ' that matches two entries is listed twice in the message.
-                                Dim intReplacedWithNext As Integer = YSUtil_Compare(value, ODNSplit(index))
-                                If intReplacedWithNext = CompareResult.Found Then
+                                Dim matchResult As Integer = YSUtil_Compare(value, ODNSplit(index))
+                                If matchResult = CompareResult.Found Then
                                     reason = m_whichFormReplyToAllDoesNotAcceptEmail
                                     If originalString.Length = 0 Then
                                         originalString = value
@@ -486,19 +486,19 @@ Partial Public Class CReplyToAllMonitor
                 End If
                 parentWIn = Nothing
                 If CBool(GetSetting(YSUtil_GetAppTitle, m_section, "SetParent", "True")) = True Then
-                    dispIntOutLook = m_engine.olApp
-                    WriteToLog("CheckForReplyToAllConfirmation", "Setting parent: " & OutlookTypeName(dispIntOutLook.ActiveWindow))
+                    olApp = m_engine.olApp
+                    WriteToLog("CheckForReplyToAllConfirmation", "Setting parent: " & OutlookTypeName(olApp.ActiveWindow))
                     ' Any active window other than an Explorer is treated as an inspector when
                     ' choosing the owner of the prompt.
-                    If OutlookTypeName(dispIntOutLook.ActiveWindow) = "Explorer" Then
-                        dispESExplorer = CType(CreateObject("SSOutlook.SSSafeExplorer", ""), Redemption.SafeExplorer)
-                        dispESExplorer.Item = dispIntOutLook.ActiveExplorer
-                        parentWIn = dispESExplorer
+                    If OutlookTypeName(olApp.ActiveWindow) = "Explorer" Then
+                        safeExplorer = CType(CreateObject("SSOutlook.SSSafeExplorer", ""), Redemption.SafeExplorer)
+                        safeExplorer.Item = olApp.ActiveExplorer
+                        parentWIn = safeExplorer
                         WriteToLog("CheckForReplyToAllConfirmation", "Setting parent to active explorer")
                     Else
-                        dispOutlookInspector = CType(CreateObject("SSOutlook.SSSafeInspector", ""), Redemption.SafeInspector)
-                        dispOutlookInspector.Item = dispIntOutLook.ActiveInspector
-                        parentWIn = dispOutlookInspector
+                        safeInspector = CType(CreateObject("SSOutlook.SSSafeInspector", ""), Redemption.SafeInspector)
+                        safeInspector.Item = olApp.ActiveInspector
+                        parentWIn = safeInspector
                         WriteToLog("CheckForReplyToAllConfirmation", "Setting parent to active inspector")
 
                     End If

@@ -49,7 +49,7 @@ Module Timer_InspectorClose
         KillApplicationTimer = True
     End Function
 
-    Private Sub m_timer_Elapsed() Handles m_timer.TimerTick
+    Private Sub m_timer_TimerTick() Handles m_timer.TimerTick
         TimerOccurred()
     End Sub
 

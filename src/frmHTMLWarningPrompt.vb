@@ -132,13 +132,13 @@ Public Class frmHTMLWarningPrompt
     ''' Shows the dialog modally and returns Yes or No, or with OkOnly, Ok or Cancel (Continue).
     ''' Closing the window by any other means returns No, the default set below.
     ''' </summary>
-    Public Function Ask(ByVal values As MsgBoxStyle, ByVal friendlyName As String, ByVal whichFormWanted As Integer, Optional ByVal parentWindow As IWin32Window = Nothing) As MsgBoxResult
+    Public Function Ask(ByVal buttons As MsgBoxStyle, ByVal friendlyName As String, ByVal whichFormWanted As Integer, Optional ByVal parentWindow As IWin32Window = Nothing) As MsgBoxResult
         On Error GoTo ErrorHandler
 
 
         ' OkOnly swaps in Ok and Continue. They sit at the same positions as Yes and No, so hiding
         ' Yes and No is what keeps them from overlapping.
-        If values = MsgBoxStyle.OkOnly Then
+        If buttons = MsgBoxStyle.OkOnly Then
             cmdOk.Visible = True
             cmdContinue.Visible = True
             cmdYes.Visible = False
@@ -197,7 +197,7 @@ ErrorHandler:
         Dim formBorderStyleWanted As FormBorderStyle
         Dim captionWanted As String
         Dim colorWanted As Color
-        Dim captionColor As String
+        Dim buttonBackColor As String
         Dim textColor As String
         Dim listOfRecipients As String
         Dim loops As Integer
@@ -206,8 +206,8 @@ ErrorHandler:
         ' No are restyled; Ok and Continue keep their look.
         If GetSetting(YSUtil_GetAppTitle(), "ReplyToAllMonitor", "ButtonFlatStyleWanted", "False") Then
             Dim buttonFlatStyle As FlatStyle = GetSetting(YSUtil_GetAppTitle(), "ReplyToAllMonitor", "ButtonFlatStyle", FlatStyle.Flat)
-            captionColor = GetSetting(YSUtil_GetAppTitle(), "ReplyToAllMonitor", "ButtonBackColor", "#333333")
-            colorWanted = ColorTranslator.FromHtml(captionColor)
+            buttonBackColor = GetSetting(YSUtil_GetAppTitle(), "ReplyToAllMonitor", "ButtonBackColor", "#333333")
+            colorWanted = ColorTranslator.FromHtml(buttonBackColor)
             textColor = GetSetting(YSUtil_GetAppTitle(), "ReplyToAllMonitor", "ButtonForeColor", "#333333")
             Dim textColorWanted As Color = ColorTranslator.FromHtml(textColor)
             cmdYes.FlatStyle = buttonFlatStyle

@@ -52,7 +52,7 @@ Friend Class frmSimpleYesNoPrompt
         Me.Close()
     End Sub
 
-    Public Function Ask(ByRef confirmationMessage As String, ByRef values As MsgBoxStyle, ByRef friendlyName As String) As MsgBoxResult
+    Public Function Ask(ByRef confirmationMessage As String, ByRef buttons As MsgBoxStyle, ByRef friendlyName As String) As MsgBoxResult
         ' Up to three recipients are listed one per line; with four or more, the first three are
         ' shown followed by "and others...". An empty list hides them, as Nothing does.
         If m_externalRecipientsList IsNot Nothing AndAlso m_externalRecipientsList.Count > 0 Then
@@ -81,7 +81,7 @@ Friend Class frmSimpleYesNoPrompt
         Return m_response
     End Function
 
-    Private Sub frmYesNoPrompt_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
+    Private Sub frmSimpleYesNoPrompt_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
         ' Any error while loading is reported in a message box and the form still opens.
         On Error GoTo PROC_ERR
 

@@ -48,7 +48,7 @@ Friend Class frmWarningYesNoPrompt
 		Me.Close()
 	End Sub
 
-	Public Function Ask(ByRef confirmationMessage As String, ByRef values As MsgBoxStyle, ByRef friendlyName As String) As MsgBoxResult
+	Public Function Ask(ByRef confirmationMessage As String, ByRef buttons As MsgBoxStyle, ByRef friendlyName As String) As MsgBoxResult
 		' The warning line stays hidden on every call.
 		lblWarning.Visible = False
 		Me.Text = friendlyName
@@ -69,7 +69,7 @@ Friend Class frmWarningYesNoPrompt
 		Return m_response
 	End Function
 
-	Private Sub frmYesNoPrompt_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
+	Private Sub frmWarningYesNoPrompt_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 		On Error GoTo PROC_ERR
 
 		YSUtil_SetTheme(Me)

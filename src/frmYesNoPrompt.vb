@@ -55,7 +55,7 @@ Friend Class frmYesNoPrompt
         Me.Close()
     End Sub
 
-    Public Function Ask(ByRef confirmationMessage As String, ByRef values As MsgBoxStyle, ByRef friendlyName As String) As MsgBoxResult
+    Public Function Ask(ByRef confirmationMessage As String, ByRef buttons As MsgBoxStyle, ByRef friendlyName As String) As MsgBoxResult
 
         ' Nothing or an empty list hides both warning labels. With four or more names, only the
         ' first three are listed, followed by "and others...".
