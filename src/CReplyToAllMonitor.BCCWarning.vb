@@ -356,12 +356,10 @@ Partial Public Class CReplyToAllMonitor
 ' are reported to the user and the reply goes ahead unless a prompt answer was already recorded.
 ProcError:
         Dim errText As String
-        Dim errObj As ErrObject
-        errObj = Err
-        errText = "Error occurred at line " & CStr(lastLineNumber) & ".  Reason: " & errObj.Description
+        errText = "Error occurred at line " & CStr(lastLineNumber) & ".  Reason: " & Err.Description
 
         YSUtil_MsgBox(errText, MsgBoxResult.Ok, "ReplyToAllMonitor.CheckForBCCWarning")
-        errObj.Clear()
+        Err.Clear()
 
     End Function
 

@@ -387,8 +387,7 @@ ErrorHandler:
 
             lineNumber = 38
             If Not m_usingOutlook2003OrBetter Then
-                Dim retval As Boolean
-                sSavePath = CYSUtil.YSUtil_GetAppDataFolder(retval) & "ReplyToAll.msg"
+                sSavePath = CYSUtil.YSUtil_GetAppDataFolder(False) & "ReplyToAll.msg"
                 lineNumber = 40
                 ' DisplayEmail reopens the message from this same AppData file, so the name
                 ' ReplyToAll.msg must match in both places and this save must finish before

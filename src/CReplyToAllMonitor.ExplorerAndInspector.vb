@@ -53,7 +53,7 @@ Partial Public Class CReplyToAllMonitor
             m_inspectorBeingRepliedTo = False
             m_explorerBeingRepliedTo = False
 
-            m_itemReplyPrefix = YSUtil_GetHelpForControl(m_langStrings, CStr(17))
+            m_itemReplyPrefix = YSUtil_GetHelpForControl(m_langStrings, "17")
 
             ' figure out which version of outlook is running
             m_usingOutlook2003OrBetter = UsingOutlook2003OrBetter()
@@ -94,7 +94,7 @@ Partial Public Class CReplyToAllMonitor
             currentStep = 64
             m_contactsFolderStoreId = olContactsFolder.StoreID
 
-            olSentFolder = Nothing
+            olContactsFolder = Nothing
             currentStep = 60
 
             olDraftsFolder = explorer.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderDrafts)
@@ -104,7 +104,7 @@ Partial Public Class CReplyToAllMonitor
             currentStep = 64
             m_draftsFolderStoreId = olDraftsFolder.StoreID
 
-            olSentFolder = Nothing
+            olDraftsFolder = Nothing
             currentStep = 80
 
             ' Only the first three explorers are kept for events; a fourth and later ones are not

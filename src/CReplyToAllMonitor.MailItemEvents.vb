@@ -152,7 +152,7 @@ Partial Public Class CReplyToAllMonitor
 		
 		' Shows a message box instead of rethrowing. The caller sees only the False return.
 		ErrHandler: 
-		Dim sMessage As String = CStr("Error occurred at line ") & nLineNbr & ".  Reason: " & Err.Description
+		Dim sMessage As String = "Error occurred at line " & nLineNbr & ".  Reason: " & Err.Description
 		CYSUtil.YSUtil_MsgBox(sMessage, MsgBoxResult.Ok, "ReplyToAllMonitor.MapUnderylingItem")
 		
 	End Function
@@ -268,7 +268,7 @@ Partial Public Class CReplyToAllMonitor
 		
 		' A failed cast to MailItem ends up here, and the function returns False.
 		ErrHandler: 
-		Dim sMessage As String = CStr("Error occurred.  Reason: ") & Err.Description
+		Dim sMessage As String = "Error occurred.  Reason: " & Err.Description
 		CYSUtil.YSUtil_MsgBox(sMessage, , "ReplyToAllMonitor.MapMailItem")
 		
 	End Function
@@ -330,7 +330,7 @@ Partial Public Class CReplyToAllMonitor
 		Exit Function
 		
 		ErrHandler: 
-		Dim sMessage As String = CStr("Error occurred.  Reason: ") & Err.Description
+		Dim sMessage As String = "Error occurred.  Reason: " & Err.Description
 		CYSUtil.YSUtil_MsgBox(sMessage, , "ReplyToAllMonitor.MapPostItem")
 		
 	End Function
@@ -392,7 +392,7 @@ Partial Public Class CReplyToAllMonitor
 		Exit Function
 		
 		ErrHandler: 
-		Dim sMessage As String = CStr("Error occurred.  Reason: ") & Err.Description
+		Dim sMessage As String = "Error occurred.  Reason: " & Err.Description
 		CYSUtil.YSUtil_MsgBox(sMessage, , "ReplyToAllMonitor.MapMeetingItem")
 		
 	End Function

@@ -191,7 +191,7 @@ ErrorHandler:
                 '                       - Sender Type:    olList = 3
                 '                       - olList = 1 = dl
 
-                Dim recipient = CType(recipients.Item(nIndex), Redemption.RDORecipient)
+                Dim recipient = recipients.Item(nIndex)
 
                 currentLine = 14
 
@@ -614,7 +614,7 @@ ErrorHandler:
                 CancelDefault = True
 
                 ' In the inspector case only the one open item is handled.
-                Dim myOlItem As Object = CType(FetchCurrentItem(), Object)
+                Dim myOlItem As Object = FetchCurrentItem()
 
                 Dim success = HandleReplyToAll(myOlItem)
                 If success = False Then
@@ -653,16 +653,12 @@ ErrorHandler:
             Dim rTAItem As Object = olItem.ReplyAll
 
             If Err.Number Then
-                Dim ns As String
-                Dim message As String
                 Err.Clear()
                 System.Windows.Forms.Application.DoEvents()
                 rTAItem = olItem.ReplyAll
 
                 If rTAItem Is Nothing Then
-                    ns = ("HandleReplyToAll")
-                    message = ("Error occurred.  Reason: " & Err.Description)
-                    WriteToLog(ns, message)
+                    WriteToLog("HandleReplyToAll", "Error occurred.  Reason: " & Err.Description)
                 End If
 
                 Err.Clear()

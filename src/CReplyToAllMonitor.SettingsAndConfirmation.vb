@@ -22,7 +22,7 @@ Partial Public Class CReplyToAllMonitor
         Dim Registry As New ElnetoShared.CRegistry
 
         Dim lResult As Integer
-        lResult = CInt(Registry.OpenKey("Software\Elneto Software\InitialRTAMSettings", RegistryHive.CurrentUser, RegistryKeyPermissionCheck.ReadWriteSubTree))
+        lResult = Registry.OpenKey("Software\Elneto Software\InitialRTAMSettings", RegistryHive.CurrentUser, RegistryKeyPermissionCheck.ReadWriteSubTree)
 
         Dim setting As String = Registry.GetString("Initialize", 0)
 
@@ -218,7 +218,7 @@ Partial Public Class CReplyToAllMonitor
             bCheckForDLs = CBool(GetSetting(YSUtil_GetAppTitle, m_section, "CheckForAnyDL", "False"))
 
             'Check for CheckForAnyDL.  See client 2339545
-            m_numberOfRecipientsThreshold = CInt(GetSetting(YSUtil_GetAppTitle, m_section, "RecipientsThreshold", CStr(2)))
+            m_numberOfRecipientsThreshold = CInt(GetSetting(YSUtil_GetAppTitle, m_section, "RecipientsThreshold", "2"))
 
             'Check to se if recipients includes DL
             If bCheckForDLs = True Then

@@ -513,9 +513,8 @@ ErrorHandler:
     ''' </summary>
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
 
-        Dim retVal As Integer
         ' bInvert 1 toggles the flash state on each call. The return value is not used.
-        retVal = FlashWindow(Me.Handle, 1)
+        FlashWindow(Me.Handle, 1)
 
         If Me.Text.Length <> 0 Then
             m_WarningTitle = Me.Text

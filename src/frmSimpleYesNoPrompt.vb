@@ -38,7 +38,7 @@ Friend Class frmSimpleYesNoPrompt
     ''' </summary>
     Public ReadOnly Property Response() As Integer
         Get
-            Return CType(m_response, Integer)
+            Return m_response
         End Get
     End Property
 

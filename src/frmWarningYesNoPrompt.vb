@@ -34,7 +34,7 @@ Friend Class frmWarningYesNoPrompt
 
 	Public ReadOnly Property Response() As Integer
 		Get
-			Return CInt(m_response)
+			Return m_response
 		End Get
 	End Property
 
