@@ -8,9 +8,9 @@ Partial Public Class CReplyToAllMonitor
     Implements ElnetoInterfaceEngine.IModuleAPI
     ' MailItem6-10 Events
     Private Sub m_olMailItem6_Close(ByRef Cancel As Boolean) Handles m_olMailItem6.Close
-        ' Any failure in the release steps jumps to L0, which reports it and still clears the
-        ' field. Cancel is never set here, so the window always closes.
-        On Error GoTo L0
+        ' Any failure in the release steps jumps to ErrHandler, which reports it and still clears
+        ' the field. Cancel is never set here, so the window always closes.
+        On Error GoTo ErrHandler
 
         'In Outlook 2007 Prevent memory leak.  See: 
         '        https://support.microsoft.com/en-us/kb/306022
@@ -30,7 +30,7 @@ Partial Public Class CReplyToAllMonitor
         ' Without this exit, a successful close would fall through into the error report below.
         Exit Sub
 
-L0:
+ErrHandler:
         ' The caption names the handler and its slot number so a report can be traced to the item
         ' that failed. Keep it in step when copying a handler to a new slot.
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "ReplyToAllMonitor.MailItem6.Close")
@@ -44,7 +44,7 @@ L0:
     ''' own field, or closing one window would drop another slot's item.
     ''' </summary>
     Private Sub m_olMailItem7_Close(ByRef Cancel As Boolean) Handles m_olMailItem7.Close
-        On Error GoTo L0
+        On Error GoTo ErrHandler
 
         'In Outlook 2007 Prevent memory leak.  See: 
         '        https://support.microsoft.com/en-us/kb/306022
@@ -59,13 +59,13 @@ L0:
 
         Exit Sub
 
-L0:
+ErrHandler:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "ReplyToAllMonitor.MailItem7.Close")
         m_olMailItem7 = Nothing
     End Sub
 
     Private Sub m_olMailItem8_Close(ByRef Cancel As Boolean) Handles m_olMailItem8.Close
-        On Error GoTo L0
+        On Error GoTo ErrHandler
 
         'In Outlook 2007 Prevent memory leak.  See: 
         '        https://support.microsoft.com/en-us/kb/306022
@@ -80,13 +80,13 @@ L0:
 
         Exit Sub
 
-L0:
+ErrHandler:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "ReplyToAllMonitor.MailItem8.Close")
         m_olMailItem8 = Nothing
     End Sub
 
     Private Sub m_olMailItem9_Close(ByRef Cancel As Boolean) Handles m_olMailItem9.Close
-        On Error GoTo L0
+        On Error GoTo ErrHandler
 
         'In Outlook 2007 Prevent memory leak.  See: 
         '        https://support.microsoft.com/en-us/kb/306022
@@ -101,13 +101,13 @@ L0:
 
         Exit Sub
 
-L0:
+ErrHandler:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "ReplyToAllMonitor.MailItem9.Close")
         m_olMailItem9 = Nothing
     End Sub
 
     Private Sub m_olMailItem10_Close(ByRef Cancel As Boolean) Handles m_olMailItem10.Close
-        On Error GoTo L0
+        On Error GoTo ErrHandler
 
         'In Outlook 2007 Prevent memory leak.  See: 
         '        https://support.microsoft.com/en-us/kb/306022
@@ -122,7 +122,7 @@ L0:
 
         Exit Sub
 
-L0:
+ErrHandler:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "ReplyToAllMonitor.MailItem10.Close")
         m_olMailItem10 = Nothing
     End Sub
@@ -300,7 +300,7 @@ L0:
     Private Sub m_olPostItem1_Close(ByRef Cancel As Boolean) Handles m_olPostItem1.Close
         ' This is the same release sequence as the mail item handlers. The destroyed field, the
         ' cleared fields and the caption must all name the same slot.
-        On Error GoTo L0
+        On Error GoTo ErrHandler
 
         'In Outlook 2007 Prevent memory leak.  See: 
         '        https://support.microsoft.com/en-us/kb/306022
@@ -315,13 +315,13 @@ L0:
 
         Exit Sub
 
-L0:
+ErrHandler:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "ReplyToAllMonitor.PostItem1.Close")
         m_olPostItem1 = Nothing
     End Sub
 
     Private Sub m_olPostItem2_Close(ByRef Cancel As Boolean) Handles m_olPostItem2.Close
-        On Error GoTo L0
+        On Error GoTo ErrHandler
 
         'In Outlook 2007 Prevent memory leak.  See: 
         '        https://support.microsoft.com/en-us/kb/306022
@@ -336,13 +336,13 @@ L0:
 
         Exit Sub
 
-L0:
+ErrHandler:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "ReplyToAllMonitor.PostItem2.Close")
         m_olPostItem2 = Nothing
     End Sub
 
     Private Sub m_olPostItem3_Close(ByRef Cancel As Boolean) Handles m_olPostItem3.Close
-        On Error GoTo L0
+        On Error GoTo ErrHandler
 
         'In Outlook 2007 Prevent memory leak.  See: 
         '        https://support.microsoft.com/en-us/kb/306022
@@ -357,13 +357,13 @@ L0:
 
         Exit Sub
 
-L0:
+ErrHandler:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "ReplyToAllMonitor.PostItem3.Close")
         m_olPostItem3 = Nothing
     End Sub
 
     Private Sub m_olPostItem4_Close(ByRef Cancel As Boolean) Handles m_olPostItem4.Close
-        On Error GoTo L0
+        On Error GoTo ErrHandler
 
         'In Outlook 2007 Prevent memory leak.  See: 
         '        https://support.microsoft.com/en-us/kb/306022
@@ -378,13 +378,13 @@ L0:
 
         Exit Sub
 
-L0:
+ErrHandler:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "ReplyToAllMonitor.PostItem4.Close")
         m_olPostItem4 = Nothing
     End Sub
 
     Private Sub m_olPostItem5_Close(ByRef Cancel As Boolean) Handles m_olPostItem5.Close
-        On Error GoTo L0
+        On Error GoTo ErrHandler
 
         'In Outlook 2007 Prevent memory leak.  See: 
         '        https://support.microsoft.com/en-us/kb/306022
@@ -399,13 +399,13 @@ L0:
 
         Exit Sub
 
-L0:
+ErrHandler:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "ReplyToAllMonitor.PostItem5.Close")
         m_olPostItem5 = Nothing
     End Sub
 
     Private Sub m_olPostItem6_Close(ByRef Cancel As Boolean) Handles m_olPostItem6.Close
-        On Error GoTo L0
+        On Error GoTo ErrHandler
 
         'In Outlook 2007 Prevent memory leak.  See: 
         '        https://support.microsoft.com/en-us/kb/306022
@@ -420,13 +420,13 @@ L0:
 
         Exit Sub
 
-L0:
+ErrHandler:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "ReplyToAllMonitor.PostItem6.Close")
         m_olPostItem6 = Nothing
     End Sub
 
     Private Sub m_olPostItem7_Close(ByRef Cancel As Boolean) Handles m_olPostItem7.Close
-        On Error GoTo L0
+        On Error GoTo ErrHandler
 
         'In Outlook 2007 Prevent memory leak.  See: 
         '        https://support.microsoft.com/en-us/kb/306022
@@ -441,13 +441,13 @@ L0:
 
         Exit Sub
 
-L0:
+ErrHandler:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "ReplyToAllMonitor.PostItem7.Close")
         m_olPostItem7 = Nothing
     End Sub
 
     Private Sub m_olPostItem8_Close(ByRef Cancel As Boolean) Handles m_olPostItem8.Close
-        On Error GoTo L0
+        On Error GoTo ErrHandler
 
         'In Outlook 2007 Prevent memory leak.  See: 
         '        https://support.microsoft.com/en-us/kb/306022
@@ -462,13 +462,13 @@ L0:
 
         Exit Sub
 
-L0:
+ErrHandler:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "ReplyToAllMonitor.PostItem8.Close")
         m_olPostItem8 = Nothing
     End Sub
 
     Private Sub m_olPostItem9_Close(ByRef Cancel As Boolean) Handles m_olPostItem9.Close
-        On Error GoTo L0
+        On Error GoTo ErrHandler
 
         'In Outlook 2007 Prevent memory leak.  See: 
         '        https://support.microsoft.com/en-us/kb/306022
@@ -483,13 +483,13 @@ L0:
 
         Exit Sub
 
-L0:
+ErrHandler:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "ReplyToAllMonitor.PostItem9.Close")
         m_olPostItem9 = Nothing
     End Sub
 
     Private Sub m_olPostItem10_Close(ByRef Cancel As Boolean) Handles m_olPostItem10.Close
-        On Error GoTo L0
+        On Error GoTo ErrHandler
 
         'In Outlook 2007 Prevent memory leak.  See: 
         '        https://support.microsoft.com/en-us/kb/306022
@@ -504,7 +504,7 @@ L0:
 
         Exit Sub
 
-L0:
+ErrHandler:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "ReplyToAllMonitor.PostItem10.Close")
         m_olPostItem10 = Nothing
     End Sub
