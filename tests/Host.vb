@@ -125,8 +125,12 @@ Public NotInheritable Class User
         Loop
     End Sub
 
+    ''' <summary>Mono's flag that a form's Shown event was raised, after its Load.</summary>
+    Private Shared ReadOnly ShownRaised As Reflection.FieldInfo = GetType(Form).GetField("shown_raised", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+
     Private Sub Answer(dialog As Form)
-        If Not dialog.Visible OrElse Not m_answered.Add(dialog) Then Return
+        ' Mono makes a dialog visible, and may run this, while its Load is still filling it in.
+        If Not dialog.Visible OrElse Not CBool(ShownRaised.GetValue(dialog)) OrElse Not m_answered.Add(dialog) Then Return
         Dim controls = Descendants(dialog)
         ' A message box under Mono draws its text itself, keeping it in a field.
         Dim message = dialog.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
